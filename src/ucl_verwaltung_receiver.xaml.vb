@@ -1,0 +1,46 @@
+Imports System.Data.Entity
+Imports helperDb_v02
+
+Public Class ucl_verwaltung_receiver
+    Private Async Sub DataGrid_PreviewExecuted(sender As Object, e As ExecutedRoutedEventArgs)
+        If e.Command Is DataGrid.DeleteCommand Then
+            Dim dg As DataGrid = sender
+            Dim sb_finddelete As New Text.StringBuilder
+            sb_finddelete.AppendLine("Wollen Sie folgende Elemente löschen?")
+            Dim sb_notPossible As New Text.StringBuilder
+            sb_notPossible.AppendLine("Folgende Elemente sind verknüpft oder vordefiniert und können nicht gelöscht werden:")
+            Dim b_notPossible As Boolean = False
+            ' Every selected row is listed in the question. A single predefined or linked row
+            ' switches the whole selection to the error message instead.
+            For Each row As receiver_v01 In dg.SelectedItems
+                sb_finddelete.AppendLine(row.bezeichnung)
+                If row.predefined = True Then
+                    sb_notPossible.AppendLine(row.bezeichnung)
+                    b_notPossible = True
+                End If
+                ' Linked means used by at least one transaction or transaction template. A row
+                ' that is both predefined and linked appears twice in the error list.
+                If row.nv_receiver_trans.Count > 0 Or row.nv_receiver_2_transtemp.Count > 0 Then
+                    sb_notPossible.AppendLine(row.bezeichnung)
+                    b_notPossible = True
+                End If
+            Next
+
+            Dim main As MainWindow = Application.Current.MainWindow
+            ' The yes/no question is shown only when no selected row is blocked.
+            If b_notPossible Then
+                Await MahApps.Metro.Controls.Dialogs.DialogManager.ShowMessageAsync(main, "Fehler", sb_notPossible.ToString)
+                e.Handled = True
+            Else
+                Dim sett As New MahApps.Metro.Controls.Dialogs.MetroDialogSettings
+                sett.AffirmativeButtonText = "Ja"
+                sett.NegativeButtonText = "Nein"
+                Dim result = Await MahApps.Metro.Controls.Dialogs.DialogManager.ShowMessageAsync(main, "Frage", sb_finddelete.ToString, MahApps.Metro.Controls.Dialogs.MessageDialogStyle.AffirmativeAndNegative, sett)
+                If result = MahApps.Metro.Controls.Dialogs.MessageDialogResult.Negative Then
+                    e.Handled = True
+                    Return
+                End If
+            End If
+        End If
+    End Sub
+End Class
