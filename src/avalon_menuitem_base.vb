@@ -6,6 +6,11 @@ Public MustInherit Class avalon_menuitem_base
   Inherits model_base
 
 #Region "Properties"
+  ''' <summary>
+  ''' Title of the panel, given by each kind of panel.
+  ''' </summary>
+  Public MustOverride ReadOnly Property bezeichnung As String
+
   Public Property cmdClose As GalaSoft.MvvmLight.CommandWpf.RelayCommand
 
   ''' <summary>

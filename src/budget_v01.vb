@@ -281,7 +281,7 @@ Partial Public Class budget_v01
             If IsNothing(symbol) Then
                 ' Views always get an image. The "Budget" resource stands in while no symbol is
                 ' set.
-                Return HHHB3.mod_help.ResourceDictionaryImagetoByte("Budget")
+                Return mod_help.ResourceDictionaryImagetoByte("Budget")
             Else
                 Return symbol
             End If
@@ -579,5 +579,21 @@ Partial Public Class budget_v01
     Public Property Chart_Series_out As LiveCharts.SeriesCollection
     Public Property Chart_Labels_out As List(Of String)
     Public Property Chart_Formatter_out As Func(Of Double, String)
+
+#Region "Fields"
+    Private v_bud_id As Integer
+    Private v_bezeichnung As String
+    Private v_color As String
+    Private v_comment As String
+    Private v_budget_scope As String
+    Private v_symbol As Byte()
+    Private v_start_date As Date
+    Private v_end_date As Date
+    Private v_aktiv As Nullable(Of Boolean)
+    Private v_busy As Boolean
+    Private v_budget_report As FlowDocument
+    Private _CanClose As Boolean
+    Private _isclosed As Boolean
+#End Region
 
 End Class

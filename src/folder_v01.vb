@@ -171,6 +171,8 @@ Public Class folder_v01
 
 #Region "All about FIXED"
 
+    Private Filters As Global.HHHB3.HHHB3.Filters.all_filters
+
     Public Sub New()
         ' Must come first, because the view's filter delegate binds to this instance.
         Filters = New Global.HHHB3.HHHB3.Filters.all_filters

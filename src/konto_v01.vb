@@ -339,7 +339,7 @@ Public Class konto_v01
                     ' FromHtml accepts forms such as "#FF8000", giving A=255, R=255, G=128, B=0,
                     ' as well as named colours. A string it cannot parse throws and falls back to
                     ' the theme brush.
-                    Dim _color As Drawing.Color = Drawing.ColorTranslator.FromHtml(color)
+                    Dim _color As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(color)
                     Dim _winColor As New System.Windows.Media.Color
                     _winColor = System.Windows.Media.Color.FromArgb(_color.A, _color.R, _color.G, _color.B)
                     Return New SolidColorBrush(_winColor)
@@ -712,7 +712,7 @@ Public Class konto_v01
         Set(ByVal value As cls_filter_extended)
             If v_filter_ext_definition IsNot value Then
                 v_filter_ext_definition = value
-                NotifyPropertyChanged("v_filter_ext_definition")
+                NotifyPropertyChanged("filter_ext_definition")
             End If
         End Set
     End Property

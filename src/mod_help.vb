@@ -2,6 +2,7 @@ Module mod_help
 
     Public WithEvents myJumpList As New Shell.JumpList
     Public _Splash As splash
+    Public _SplashVM As MainModel_Splash
     Public isRestart As Boolean = False
 
     ''' <summary>

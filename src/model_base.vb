@@ -88,6 +88,8 @@ Public Class model_base : Implements INotifyPropertyChanged, IEditableObject, ID
         Dispose(True)
 
     End Sub
+    'Child collections whose changes the entity follows
+    Protected _Collections As System.Collections.Specialized.INotifyCollectionChanged()
     'Collections Changed
     Private Sub Collection_CollectionChanged(sender As Object, e As System.Collections.Specialized.NotifyCollectionChangedEventArgs)
 
@@ -107,9 +109,15 @@ Public Class model_base : Implements INotifyPropertyChanged, IEditableObject, ID
         End Get
     End Property
     Overridable Function Validate() As IEnumerable(Of ComponentModel.DataAnnotations.ValidationResult)
-        model_validator.ValidateEntity(Me)
-        Return model_validator.ValidateEntity(Me)
+        Return New model_validation(Of model_base)().Validate(Me)
     End Function
+
+    Protected v_haserrors As Boolean = True
+    ReadOnly Property hasErrors As Boolean
+        Get
+            Return v_haserrors
+        End Get
+    End Property
 
     Public Function GetPropertyValidationError(propertyName As String) As String
 

@@ -150,4 +150,5 @@ Public Class transrep_2_kat
     Private v_category_id As Integer
     Private v_transrep As transactions_repeat_v01
     Private v_category As category_v01
+    Private v_helpname As String
 End Class

@@ -144,5 +144,6 @@ Public Class transtemp_2_kat
     Private v_category_id As Integer
     Private v_nv_transtemp_2_kat_back As transactions_template_v01
     Private v_nv_cat_2_transtemp_back As category_v01
+    Private v_helpname As String
 
 End Class
