@@ -66,13 +66,7 @@ Partial Public Class MainViewModel
 #Region "Datenbank innerhalb des Programms öffnen"
 
 #Region "Properties"
-    Private __LastUsedDBs As New ObservableCollection(Of cls_lastdb)
 
-    ''' <summary>
-    ''' The filter object for the last-used database list is created once and kept for the lifetime
-    ''' of the view model.
-    ''' </summary>
-    Public Property fil_lastuseddbs As New cls_filter_lastuseddb
 
 #End Region
 
@@ -481,7 +475,6 @@ Partial Public Class MainViewModel
 
 #Region "Properties"
     'Global search of Konto
-    Public Property __konten As New ObservableCollection(Of konto_v01)
 
 #End Region
 
@@ -559,7 +552,6 @@ Partial Public Class MainViewModel
 
 #Region "Menü vorbereiten"
 
-    Public Property __menucollection As ObservableCollection(Of Object) = New ObservableCollection(Of Object)
 
 #Region "Members"
     ''' ----------Verwaltung
@@ -594,33 +586,12 @@ Partial Public Class MainViewModel
 #End Region
 
 #Region "Context aufbauen"
-    ''' ---------- Contextmenü und Untermenüs
-    Public Property v_allgemein_selected As Boolean = True
-    ''' <summary>
-    ''' All context groups start collapsed; at startup only the general tab, v_allgemein_selected,
-    ''' is selected.
-    ''' </summary>
-    Public Property v_context_konto_active As Visibility = Visibility.Collapsed
 
-    Public Property v_context_kontojournal_active As Visibility = Visibility.Collapsed
-    Public Property v_context_kontojournal_selected As Boolean = False
 
-    Public Property v_context_kontoreport_active As Visibility = Visibility.Collapsed
-    Public Property v_context_kontoreport_selected As Boolean = False
 
-    Public Property v_context_search_active As Visibility = Visibility.Collapsed
 
-    Public Property v_context_budget_active As Visibility = Visibility.Collapsed
 
-    Public Property v_context_transrep_active As Visibility = Visibility.Collapsed
-    Public Property v_context_transtemp_active As Visibility = Visibility.Collapsed
-    Public Property v_context_transstack_active As Visibility = Visibility.Collapsed
-    Public Property v_context_documents_active As Visibility = Visibility.Collapsed
-    Public Property v_context_archiv_active As Visibility = Visibility.Collapsed
-    Public Property v_context_balancer_active As Visibility = Visibility.Collapsed
-    Public Property v_context_savingtargets_active As Visibility = Visibility.Collapsed
 
-    Public Property v_context_reports_active As Visibility = Visibility.Collapsed
 
 #End Region
 
@@ -630,11 +601,6 @@ Partial Public Class MainViewModel
 
 #Region "Properties"
 
-    ''' <summary>
-    ''' Globale Liste zur Auswahl an allen  notwendigen Stellen eines Ordners
-    ''' </summary>
-    ''' <remarks>Allgemein und global nur noch lesend für die anderen Bereiche</remarks>
-    Public Property __folders As ObservableCollection(Of folder_v01) = New ObservableCollection(Of folder_v01)
 #End Region
 
 #Region "Commands"
@@ -665,13 +631,6 @@ Partial Public Class MainViewModel
 
 
 #Region "Properties"
-    ''' <summary>
-    ''' Liste enthält alle wichtigen Programmnachrichten
-    ''' Bereich Hinweise: Startnachrichten
-    ''' Oder komplette Verwaltung von Hinweisen. Generierte Hinweise! geozierte Hinweise!
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property __messages As ObservableCollection(Of message_v01) = New ObservableCollection(Of message_v01)
 
 #End Region
 
@@ -702,7 +661,6 @@ Partial Public Class MainViewModel
 
 #Region "Properties"
 
-    Public Property __reports As New ObservableCollection(Of report_base_v01)
     ''' <summary>
     ''' Starts empty; it holds no entries until something fills it.
     ''' </summary>
@@ -874,9 +832,7 @@ Partial Public Class MainViewModel
 #Region "Buchungsvorlagen verwalten"
 
 #Region "Properties"
-    Public Property __transactions_template As New ObservableCollection(Of transactions_template_v01)
 
-    Public Property __ttemp2k As New ObservableCollection(Of transtemp_2_kat)
 #End Region
 
 #Region "Commands"
@@ -921,9 +877,7 @@ Partial Public Class MainViewModel
 #Region "Wiederholungsbuchungen verwalten"
 
 #Region "Properties"
-    Public Property __transactions_repeat As New ObservableCollection(Of transactions_repeat_v01)
 
-    Public Property __trep2k As New ObservableCollection(Of transrep_2_kat)
 #End Region
 
 #Region "Commands"
@@ -970,8 +924,6 @@ Partial Public Class MainViewModel
 
 #Region "PROPERTIES"
 
-    Public Property __transactions As New ObservableCollection(Of transactions_v01) ' Globale Liste zu Auswahl aller Buchungen
-    Public Property __t2k As New ObservableCollection(Of trans_2_kat) ' Globale Liste aller Kategorien
 #End Region
 
 #Region "Commands"
@@ -1037,7 +989,6 @@ Partial Public Class MainViewModel
 #Region "Kategorien verwalten"
 
 #Region "Properties"
-    Public Property __categories As ObservableCollection(Of category_v01) = New ObservableCollection(Of category_v01)
 
 #End Region
 
@@ -1061,7 +1012,6 @@ Partial Public Class MainViewModel
 #Region "Tags Logik"
 
 #Region "Properties"
-    Public Property __tags As ObservableCollection(Of tags_v01) = New ObservableCollection(Of tags_v01)
 
 #End Region
 
@@ -1077,7 +1027,6 @@ Partial Public Class MainViewModel
 
 #Region "Properties"
 
-    Public Property __persons As ObservableCollection(Of person_v01) = New ObservableCollection(Of person_v01)
 
 #End Region
 
@@ -1093,7 +1042,6 @@ Partial Public Class MainViewModel
 #Region "Commands"
 
 
-    Public Property __settings As ObservableCollection(Of settings) = New ObservableCollection(Of settings)
 
 
     ''' <summary>
@@ -1117,18 +1065,11 @@ Partial Public Class MainViewModel
 
 
 #Region "Globale Informationen und ENUMS"
-    ''' <summary>
-    ''' Globale Liste der Empfänger
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property __reveicer As ObservableCollection(Of receiver_v01) = New ObservableCollection(Of receiver_v01)
 
     Public Property AppIcons As cls_imagesets_available = New cls_imagesets_available
 
-    Public Property v_imageset_current As imagesets_v01 = Nothing
 
 #Region "Status"
-    Public Property __status As ObservableCollection(Of trans_status_v01) = New ObservableCollection(Of trans_status_v01)
 
 #Region "Commands"
 
@@ -1172,18 +1113,12 @@ Partial Public Class MainViewModel
 
 #Region "TypenGlobal"
 
-    Public Property __typen As ObservableCollection(Of trans_typ_v01) = New ObservableCollection(Of trans_typ_v01)
 
 #End Region
 
 #Region "Filter Udn ListManagement"
 
 
-    ''' <summary>
-    ''' Zentrales Filtermanagement auf Kollektionsebene
-    ''' </summary>
-    ''' <remarks>Wird über das gesamte Programm weitergereicht mit einstellbarer Klassenrepräsentanz bzw. einem einheitlichen Klassennamen</remarks>
-    Public Property Filters As Global.HHHB3.HHHB3.Filters.all_filters = New Global.HHHB3.HHHB3.Filters.all_filters
 
 #End Region
 
@@ -1200,39 +1135,15 @@ Partial Public Class MainViewModel
     ''' </summary>
     Private dispatcher As Dispatcher = Dispatcher.CurrentDispatcher
 
-    ''' <summary>
-    ''' Created once with the view model and kept for its whole lifetime.
-    ''' </summary>
-    Public Property ctoast As cls_toaster_win10 = New cls_toaster_win10
 #End Region
 
 
 #Region "Properties"
-    ''' <summary>
-    ''' Anwendungsweite Statusleiste nutzen für Anzeige der Backgroundprozesse
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property v_isbusy As Boolean = True
-
-    ''' <summary>
-    ''' Datenbankservice für alle Datenzugriffe innerhalb des ViewModels
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property dbo As hhhb3_model = New hhhb3_model
-
-    ''' <summary>
-    ''' Pfad an dem die Datenbank liegt die aktuell vom System benutzt wird
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property _CurrentDatabasePath As String = mod_help.GetValueFromRegistryKey("db_lastused")
 
 
 
-    ''' <summary>
-    ''' Für die Erfassung wird immer das Tagesdatum als Infovorgabe gewählt
-    ''' </summary>
-    ''' <remarks></remarks>
-    Public Property v_preset_date As Date = Date.Now
+
+
 
 
 #End Region

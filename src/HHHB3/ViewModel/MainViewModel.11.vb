@@ -26,13 +26,13 @@ Namespace HHHB3.ViewModel
         ''' This field has no initializer. It must be assigned before CheckToasterLambda runs, or
         ''' reading ToastEnabled throws.
         ''' </summary>
-        Dim ctoast As cls_toaster_win10
+        Dim ctoast As cls_toaster_win10 = New cls_toaster_win10
 #End Region
 
 #Region "Datadeclaration"
 
 #Region "Collections"
-        Private v_preset_date As Date
+        Private v_preset_date As Date = Date.Now
         Private v_preset_receiver_id As Integer
         Private v_preset_status_id As Integer
         Private v_preset_person_id As Integer
@@ -116,27 +116,10 @@ Namespace HHHB3.ViewModel
 
 #Region "Commands"
 
-        Private _cmdSaveAll As RelayCommand
-        Private _cmdRecalculateAll As RelayCommand
-        Private _cmdRecalculateAccounts As RelayCommand
-        Private _cmdRepairDB As RelayCommand
 
 #Region "Command Property"
 
 #Region "Save"
-        ''' <summary>
-        ''' The setter does not raise PropertyChanged. A command assigned after the view has bound
-        ''' to this property is not picked up by those bindings. The same holds for the other
-        ''' command properties.
-        ''' </summary>
-        Public Property cmdSaveAll() As RelayCommand
-            Get
-                Return Me._cmdSaveAll
-            End Get
-            Set(ByVal value As RelayCommand)
-                Me._cmdSaveAll = value
-            End Set
-        End Property
 
 
         ''' <summary>
@@ -150,33 +133,9 @@ Namespace HHHB3.ViewModel
 
 #End Region
 
-        Public Property cmdRecalculateAll() As RelayCommand
-            Get
-                Return Me._cmdRecalculateAll
-            End Get
-            Set(ByVal value As RelayCommand)
-                Me._cmdRecalculateAll = value
-            End Set
-        End Property
-
-        Public Property cmdRecalculateAccounts() As RelayCommand
-            Get
-                Return Me._cmdRecalculateAccounts
-            End Get
-            Set(ByVal value As RelayCommand)
-                Me._cmdRecalculateAccounts = value
-            End Set
-        End Property
 
 
-        Public Property cmdRepairDB() As RelayCommand
-            Get
-                Return Me._cmdRepairDB
-            End Get
-            Set(ByVal value As RelayCommand)
-                Me._cmdRepairDB = value
-            End Set
-        End Property
+
 #End Region
 
 #Region "Command Actions"

@@ -14,8 +14,8 @@ Partial Public Class MainViewModel
     ''' <summary>
     ''' Supplies the filter predicates used by the active and inactive folder views.
     ''' </summary>
-    Private Filters As Global.HHHB3.HHHB3.Filters.all_filters
-    Private dbo As hhhb3_model
+    Private Filters As Global.HHHB3.HHHB3.Filters.all_filters = New Global.HHHB3.HHHB3.Filters.all_filters
+    Private dbo As hhhb3_model = New hhhb3_model
 
 #Region "Normal Properties"
     Private _MenuCollection As ListCollectionView
@@ -33,95 +33,14 @@ Partial Public Class MainViewModel
     End Property
 
 
-    Private _MenuVerwaltung As cls_menuitem_verwaltung
-    Public Property MenuVerwaltung As cls_menuitem_verwaltung
-        Get
-            Return _MenuVerwaltung
-        End Get
-        Set(value As cls_menuitem_verwaltung)
-            _MenuVerwaltung = value
-        End Set
-    End Property
 
-    Private _MenuHome As cls_menuitem_home
-    Public Property MenuHome As cls_menuitem_home
-        Get
-            Return _MenuHome
-        End Get
-        Set(value As cls_menuitem_home)
-            _MenuHome = value
-        End Set
-    End Property
 
-    Private _MenuTransRepeatOverview As cls_menuitem_transrep_overview
-    Public Property MenuTransRepeatOverview As cls_menuitem_transrep_overview
-        Get
-            Return _MenuTransRepeatOverview
-        End Get
-        Set(value As cls_menuitem_transrep_overview)
-            _MenuTransRepeatOverview = value
-        End Set
-    End Property
 
-    Private _MenuTransTemplateOverview As cls_menuitem_transtemp_overview
-    Public Property MenuTransTemplateOverview As cls_menuitem_transtemp_overview
-        Get
-            Return _MenuTransTemplateOverview
-        End Get
-        Set(value As cls_menuitem_transtemp_overview)
-            _MenuTransTemplateOverview = value
-        End Set
-    End Property
 
-    Private _MenuTransStack As cls_menuitem_transstack
-    Public Property MenuTransStack As cls_menuitem_transstack
-        Get
-            Return _MenuTransStack
-        End Get
-        Set(value As cls_menuitem_transstack)
-            _MenuTransStack = value
-        End Set
-    End Property
 
-    Private _MenuDocuments As cls_menuitem_documents
-    Public Property MenuDocuments As cls_menuitem_documents
-        Get
-            Return _MenuDocuments
-        End Get
-        Set(value As cls_menuitem_documents)
-            _MenuDocuments = value
-        End Set
-    End Property
 
-    Private _MenuArchiv As cls_menuitem_archiv
-    Public Property MenuArchiv As cls_menuitem_archiv
-        Get
-            Return _MenuArchiv
-        End Get
-        Set(value As cls_menuitem_archiv)
-            _MenuArchiv = value
-        End Set
-    End Property
 
-    Private _MenuBalancer As cls_menuitem_balancer
-    Public Property MenuBalancer As cls_menuitem_balancer
-        Get
-            Return _MenuBalancer
-        End Get
-        Set(value As cls_menuitem_balancer)
-            _MenuBalancer = value
-        End Set
-    End Property
 
-    Private _MenuSavingTargets As cls_menuitem_savingtargets
-    Public Property MenuSavingTargets As cls_menuitem_savingtargets
-        Get
-            Return _MenuSavingTargets
-        End Get
-        Set(value As cls_menuitem_savingtargets)
-            _MenuSavingTargets = value
-        End Set
-    End Property
 
     Private v_menucurrentobject As Object
     Public Property MenuCurrentObject As Object
@@ -192,7 +111,7 @@ Partial Public Class MainViewModel
     ''' General tab flag. The fallback in MenuCurrentObject sets it to True when no context tab is
     ''' selected.
     ''' </summary>
-    Private v_allgemein_selected As Boolean
+    Private v_allgemein_selected As Boolean = True
     Public Property AllgemeinSelected As Boolean
         Get
             Return v_allgemein_selected
@@ -203,7 +122,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_konto_active As Visibility
+    Private v_context_konto_active As Visibility = Visibility.Collapsed
 
     Public Property ContextKontoActive As Visibility
         Get
@@ -234,7 +153,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_kontojournal_active As Visibility
+    Private v_context_kontojournal_active As Visibility = Visibility.Collapsed
 
     Public Property ContextKontoJournalActive As Visibility
         Get
@@ -264,7 +183,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_kontoreport_active As Visibility
+    Private v_context_kontoreport_active As Visibility = Visibility.Collapsed
 
     Public Property ContextKontoReportActive As Visibility
         Get
@@ -295,7 +214,7 @@ Partial Public Class MainViewModel
     End Property
 
 
-    Private v_context_search_active As Visibility
+    Private v_context_search_active As Visibility = Visibility.Collapsed
 
     Public Property ContextSearchActive As Visibility
         Get
@@ -324,7 +243,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_budget_active As Visibility
+    Private v_context_budget_active As Visibility = Visibility.Collapsed
 
     Public Property ContextBudgetActive As Visibility
         Get
@@ -353,7 +272,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_transrep_active As Visibility
+    Private v_context_transrep_active As Visibility = Visibility.Collapsed
 
     Public Property ContextTransRepActive As Visibility
         Get
@@ -382,7 +301,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_transtemp_active As Visibility
+    Private v_context_transtemp_active As Visibility = Visibility.Collapsed
 
     Public Property ContextTransTempActive As Visibility
         Get
@@ -411,7 +330,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_transstack_active As Visibility
+    Private v_context_transstack_active As Visibility = Visibility.Collapsed
 
     Public Property ContextTransStackActive As Visibility
         Get
@@ -440,7 +359,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_documents_active As Visibility
+    Private v_context_documents_active As Visibility = Visibility.Collapsed
 
     Public Property ContextDocumentsActive As Visibility
         Get
@@ -470,7 +389,7 @@ Partial Public Class MainViewModel
     End Property
 
 
-    Private v_context_archiv_active As Visibility
+    Private v_context_archiv_active As Visibility = Visibility.Collapsed
 
     Public Property ContextArchivActive As Visibility
         Get
@@ -499,7 +418,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_balancer_active As Visibility
+    Private v_context_balancer_active As Visibility = Visibility.Collapsed
 
     Public Property ContextBalancerActive As Visibility
         Get
@@ -528,7 +447,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_savingtargets_active As Visibility
+    Private v_context_savingtargets_active As Visibility = Visibility.Collapsed
 
     Public Property ContextSavingTargetsActive As Visibility
         Get
@@ -557,7 +476,7 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-    Private v_context_reports_active As Visibility
+    Private v_context_reports_active As Visibility = Visibility.Collapsed
 
     Public Property ContextReportsActive As Visibility
         Get
@@ -608,15 +527,6 @@ Partial Public Class MainViewModel
 
 #Region "cmdMenuAdd"
 
-    Private _cmdMenuAdd As RelayCommand(Of Object)
-    Public Property cmdMenuAdd() As RelayCommand(Of Object)
-        Get
-            Return _cmdMenuAdd
-        End Get
-        Set(ByVal value As RelayCommand(Of Object))
-            _cmdMenuAdd = value
-        End Set
-    End Property
 
     ''' <summary>
     ''' Decides whether a page may be opened. Nothing is refused. Verwaltung, settings and home are
@@ -1061,7 +971,7 @@ Partial Public Class MainViewModel
 
 #Region "Folder"
 
-    Private WithEvents __folders As ObservableCollection(Of folder_v01)
+    Private WithEvents __folders As ObservableCollection(Of folder_v01) = New ObservableCollection(Of folder_v01)
 
     Private _Folders As ListCollectionView
     Public Property Folders As ListCollectionView

@@ -22,14 +22,9 @@ Namespace HHHB3.ViewModel
 
 #Region "--------------- Declarations ---------------"
 
-        Private _cmdFolderAdd As RelayCommand
         Private _MessagesAll As ListCollectionView
         Private _MessagesUnread As ListCollectionView
-        Private _cmdMessagesDeleteAll As RelayCommand
-        Private _cmdMessagesShow As RelayCommand
         Private _Reports As ListCollectionView
-        Private _ReportsAvailable As List(Of Tuple(Of String, String, String))
-        Private _cmdReportAdd As RelayCommand
 
 
 #End Region
@@ -48,22 +43,11 @@ Namespace HHHB3.ViewModel
 
 #Region "--------------- Declarations ---------------"
 
-        Public WithEvents cmdFolderEdit As RelayCommand(Of folder_v01)
-        Public WithEvents cmdFolderDelete As RelayCommand(Of folder_v01)
-        Public WithEvents cmdFolderArchive As RelayCommand(Of folder_v01)
 
 #End Region
 
 #Region "--------------- Properties ---------------"
 
-        Public Property cmdFolderAdd As RelayCommand
-            Get
-                Return _cmdFolderAdd
-            End Get
-            Set(value As RelayCommand)
-                _cmdFolderAdd = value
-            End Set
-        End Property
 
 #End Region
 
@@ -118,8 +102,7 @@ Namespace HHHB3.ViewModel
         ''' collection. Assigning the field moves the CollectionChanged handler to the new
         ''' collection.
         ''' </summary>
-        Dim WithEvents __messages As ObservableCollection(Of message_v01)
-        Public WithEvents cmdMessageSetRead As RelayCommand(Of message_v01)
+        Dim WithEvents __messages As ObservableCollection(Of message_v01) = New ObservableCollection(Of message_v01)
 
 #End Region
 
@@ -155,23 +138,7 @@ Namespace HHHB3.ViewModel
             End Get
         End Property
 
-        Public Property cmdMessagesDeleteAll As RelayCommand
-            Get
-                Return _cmdMessagesDeleteAll
-            End Get
-            Set(value As RelayCommand)
-                _cmdMessagesDeleteAll = value
-            End Set
-        End Property
 
-        Public Property cmdMessagesShow As RelayCommand
-            Get
-                Return _cmdMessagesShow
-            End Get
-            Set(value As RelayCommand)
-                _cmdMessagesShow = value
-            End Set
-        End Property
 
 #End Region
 
@@ -197,11 +164,7 @@ Namespace HHHB3.ViewModel
 
 #Region "--------------- Declarations ---------------"
 
-        Dim WithEvents __reports As ObservableCollection(Of report_base_v01)
-        Public WithEvents cmdReportDelete As RelayCommand(Of report_base_v01)
-        Public WithEvents cmdReportDo As RelayCommand(Of report_base_v01)
-        Public WithEvents cmdReportPrint As RelayCommand(Of report_base_v01)
-        Public WithEvents cmdReportSave As RelayCommand(Of report_base_v01)
+        Dim WithEvents __reports As New ObservableCollection(Of report_base_v01)
 
 
 #End Region
@@ -217,23 +180,7 @@ Namespace HHHB3.ViewModel
             End Set
         End Property
 
-        Public Property ReportsAvailable As List(Of Tuple(Of String, String, String))
-            Get
-                Return _ReportsAvailable
-            End Get
-            Set(value As List(Of Tuple(Of String, String, String)))
-                _ReportsAvailable = value
-            End Set
-        End Property
 
-        Public Property cmdReportAdd As RelayCommand
-            Get
-                Return _cmdReportAdd
-            End Get
-            Set(value As RelayCommand)
-                _cmdReportAdd = value
-            End Set
-        End Property
 
 #End Region
 
@@ -246,9 +193,9 @@ Namespace HHHB3.ViewModel
 
 #Region "--------------- Declarations ---------------"
 
-        Private WithEvents __konten As ObservableCollection(Of konto_v01)
+        Private WithEvents __konten As New ObservableCollection(Of konto_v01)
 
-        Private WithEvents __transactions As ObservableCollection(Of transactions_v01)
+        Private WithEvents __transactions As New ObservableCollection(Of transactions_v01)
 
 #End Region
 

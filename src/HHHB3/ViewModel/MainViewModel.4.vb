@@ -15,10 +15,6 @@ Namespace HHHB3.ViewModel
     Partial Public Class MainViewModel
         Inherits ViewModelBase
 
-        Private Property __categories As ObservableCollection(Of category_v01)
-        Private Property __persons As ObservableCollection(Of person_v01)
-        Public Property SettingsCurrent As settings
-        Private Property __reveicer As ObservableCollection(Of receiver_v01)
 #Region "method"
 
 

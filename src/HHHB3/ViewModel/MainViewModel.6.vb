@@ -60,11 +60,11 @@ Namespace HHHB3.ViewModel
         ''' <summary>
         '''  06.08.2019 klappt der trick von persons mit e.action=reset auch hier! hat keine abhängigen collections referenzen in collections!
         ''' </summary>
-        Private WithEvents __transactions_template As ObservableCollection(Of transactions_template_v01)
+        Private WithEvents __transactions_template As New ObservableCollection(Of transactions_template_v01)
         ''' <summary>
         '''  06.08.2019 klappt der trick von persons mit e.action=reset auch hier! hat keine abhängigen collections referenzen in collections!
         ''' </summary>
-        Private WithEvents __ttemp2k As ObservableCollection(Of transtemp_2_kat)
+        Private WithEvents __ttemp2k As New ObservableCollection(Of transtemp_2_kat)
 
         Private _Transactions_Template As ListCollectionView
         Public Property Transactions_Template As ListCollectionView
@@ -131,74 +131,14 @@ Namespace HHHB3.ViewModel
 #End Region 'Observable-collections
 
 #Region "Transactions_Template"
-        Private _cmdTransactionTemplateAdd As RelayCommand(Of Object())
-        Public Property cmdTransactionTemplateAdd As RelayCommand(Of Object())
-            Get
-                Return _cmdTransactionTemplateAdd
-            End Get
-            Set(value As RelayCommand(Of Object()))
-                _cmdTransactionTemplateAdd = value
-            End Set
-        End Property
 
-        Public Property cmdTransactionTemplateEdit As GalaSoft.MvvmLight.CommandWpf.RelayCommand(Of transactions_template_v01)
 
-        Private _cmdTransactionTemplateSelectionChanged As RelayCommand(Of IList)
-        Public Property cmdTransactionTemplateSelectionChanged As RelayCommand(Of IList)
-            Get
-                Return _cmdTransactionTemplateSelectionChanged
-            End Get
-            Set(value As RelayCommand(Of IList))
-                _cmdTransactionTemplateSelectionChanged = value
-            End Set
-        End Property
 
-        Private _cmdTransactionTemplateEditIndirect As RelayCommand
-        Public Property cmdTransactionTemplateEditIndirect As RelayCommand
-            Get
-                Return _cmdTransactionTemplateEditIndirect
-            End Get
-            Set(value As RelayCommand)
-                _cmdTransactionTemplateEditIndirect = value
-            End Set
-        End Property
 
-        Private _cmdTransactionTemplateDuplicate As RelayCommand
-        Public Property cmdTransactionTemplateDuplicate As RelayCommand
-            Get
-                Return _cmdTransactionTemplateDuplicate
-            End Get
-            Set(value As RelayCommand)
-                _cmdTransactionTemplateDuplicate = value
-            End Set
-        End Property
 
-        Private _cmdTransactionsTemplateDelete As RelayCommand
-        Public Property cmdTransactionsTemplateDelete As RelayCommand
-            Get
-                Return _cmdTransactionsTemplateDelete
-            End Get
-            Set(value As RelayCommand)
-                _cmdTransactionsTemplateDelete = value
-            End Set
-        End Property
 
-        Public Property cmdTransactionTemplateCatAdd As RelayCommand(Of transactions_template_v01)
 
-        Private _cmdTransactionTemplateCatDelete As RelayCommand(Of Object())
-        Public Property cmdTransactionTemplateCatDelete As RelayCommand(Of Object())
-            Get
-                Return _cmdTransactionTemplateCatDelete
-            End Get
-            Set(value As RelayCommand(Of Object()))
-                _cmdTransactionTemplateCatDelete = value
-            End Set
-        End Property
 
-        Public Property cmdTransactionTemplateCatEdit As GalaSoft.MvvmLight.CommandWpf.RelayCommand(Of transtemp_2_kat)
-        Public Property cmdTransactionTemplateSaveChanges As GalaSoft.MvvmLight.CommandWpf.RelayCommand(Of transactions_template_v01)
-        Private _cmdExecuteTransactionTemp As RelayCommand(Of transactions_template_v01)
-        Private _cmdTransTempImage As RelayCommand(Of transactions_template_v01)
 
         Private Sub ExecuteTransactionTemp(v_seltemplate As transactions_template_v01)
             Dim a_trans As New transactions_v01
@@ -236,23 +176,7 @@ Namespace HHHB3.ViewModel
             End If
         End Sub
 
-        Public Property cmdExecuteTransactionTemp As RelayCommand(Of transactions_template_v01)
-            Get
-                Return _cmdExecuteTransactionTemp
-            End Get
-            Set(value As RelayCommand(Of transactions_template_v01))
-                _cmdExecuteTransactionTemp = value
-            End Set
-        End Property
 
-        Public Property cmdTransTempImage As RelayCommand(Of transactions_template_v01)
-            Get
-                Return _cmdTransTempImage
-            End Get
-            Set(value As RelayCommand(Of transactions_template_v01))
-                _cmdTransTempImage = value
-            End Set
-        End Property
 
         Private Sub TransactionTemplateSelectionChanged(v_selected_items As IList)
             If TransTempSelectedItems IsNot Nothing Then
@@ -427,8 +351,8 @@ Namespace HHHB3.ViewModel
 #End Region 'Transactions_Template
 
 #Region "TRansactions repeat"
-        Private WithEvents __transactions_repeat As ObservableCollection(Of transactions_repeat_v01)
-        Private WithEvents __trep2k As ObservableCollection(Of transrep_2_kat)
+        Private WithEvents __transactions_repeat As New ObservableCollection(Of transactions_repeat_v01)
+        Private WithEvents __trep2k As New ObservableCollection(Of transrep_2_kat)
 
         Private _Transactions_Repeat As ListCollectionView
         Public Property Transactions_Repeat As ListCollectionView
@@ -505,84 +429,17 @@ Namespace HHHB3.ViewModel
             End If
         End Sub
 
-        Private _cmdTransactionRepeatAdd As RelayCommand(Of Object())
-        Public Property cmdTransactionRepeatAdd() As RelayCommand(Of Object())
-            Get
-                Return _cmdTransactionRepeatAdd
-            End Get
-            Set(value As RelayCommand(Of Object()))
-                _cmdTransactionRepeatAdd = value
-            End Set
-        End Property
-
-        Public Property cmdTransactionRepeatEdit() As RelayCommand(Of transactions_repeat_v01)
-
-        Private _cmdTransactionRepeatSelectionChanged As RelayCommand(Of IList)
-        Public Property cmdTransactionRepeatSelectionChanged() As RelayCommand(Of IList)
-            Get
-                Return _cmdTransactionRepeatSelectionChanged
-            End Get
-            Set(value As RelayCommand(Of IList))
-                _cmdTransactionRepeatSelectionChanged = value
-            End Set
-        End Property
-
-        Private _cmdTransactionRepeatEditIndirect As RelayCommand
-        Public Property cmdTransactionRepeatEditIndirect() As RelayCommand
-            Get
-                Return _cmdTransactionRepeatEditIndirect
-            End Get
-            Set(value As RelayCommand)
-                _cmdTransactionRepeatEditIndirect = value
-            End Set
-        End Property
-
-        Private _cmdTransactionsRepeatDuplicate As RelayCommand
-        Public Property cmdTransactionsRepeatDuplicate() As RelayCommand
-            Get
-                Return _cmdTransactionsRepeatDuplicate
-            End Get
-            Set(value As RelayCommand)
-                _cmdTransactionsRepeatDuplicate = value
-            End Set
-        End Property
-
-        Private _cmdTransactionsRepeatDelete As RelayCommand
-        Public Property cmdTransactionsRepeatDelete() As RelayCommand
-            Get
-                Return _cmdTransactionsRepeatDelete
-            End Get
-            Set(value As RelayCommand)
-                _cmdTransactionsRepeatDelete = value
-            End Set
-        End Property
-
-        Public Property cmdTransactionRepeatCatAdd As RelayCommand(Of transactions_repeat_v01)
-
-        Private _cmdTransactionRepeatCatDelete As RelayCommand(Of Object())
-        Public Property cmdTransactionRepeatCatDelete As RelayCommand(Of Object())
-            Get
-                Return _cmdTransactionRepeatCatDelete
-            End Get
-            Set(value As RelayCommand(Of Object()))
-                _cmdTransactionRepeatCatDelete = value
-            End Set
-        End Property
-
-        Public Property cmdTransactionRepeatCatEdit As RelayCommand(Of transrep_2_kat)
 
 
-        Public Property cmdTransactionRepeatSaveChanges As RelayCommand(Of transactions_repeat_v01)
 
-        Private _cmdTransactionRepeatExecute As RelayCommand
-        Public Property cmdTransactionRepeatExecute As RelayCommand
-            Get
-                Return _cmdTransactionRepeatExecute
-            End Get
-            Set(value As RelayCommand)
-                _cmdTransactionRepeatExecute = value
-            End Set
-        End Property
+
+
+
+
+
+
+
+
 
         ''' <summary>
         ''' 08.08.2019 checkt, ob property eine inhalt hat. wenn nicht, wird er gesetzt. Kann irgendwann entfernt werden

@@ -25,12 +25,7 @@ Namespace HHHB3.ViewModel
 		Private _Persons As ListCollectionView
 		Private _Persons_Aktiv As ListCollectionView
 		Private _Settings As ListCollectionView
-		Private _cmdSaveSettings As RelayCommand(Of Boolean)
-		Private _cmdCancelSettings As RelayCommand
 
-		Private _cmdGetDocumentPath As RelayCommand
-		Private _cmdGetDocumentWatchPath As RelayCommand
-		Private _cmdGetBackupPath As RelayCommand
 		Private _Receivers As ListCollectionView
 		Private _Receivers_Aktiv As ListCollectionView
 
@@ -38,7 +33,6 @@ Namespace HHHB3.ViewModel
 		Private m_AccentColors As List(Of AccentColorMenuData)
 		Private m_AppThemes As List(Of AppThemeMenuData)
 
-		Private _AppIcons As cls_imagesets_available
 		Private v_imageset_current As ResourceDictionary
 
 		Private v_current_theme_color As AppThemeMenuData
@@ -89,7 +83,7 @@ Namespace HHHB3.ViewModel
 #End Region
 
 #Region "Tags"
-		Private WithEvents __tags As ObservableCollection(Of tags_v01)
+		Private WithEvents __tags As ObservableCollection(Of tags_v01) = New ObservableCollection(Of tags_v01)
 		Public Property Tags() As ListCollectionView
 			Get
 				Return _Tags
@@ -177,14 +171,6 @@ Namespace HHHB3.ViewModel
 			End If
 		End Function
 
-		Public Property cmdTagImage() As RelayCommand(Of tags_v01)
-			Get
-				Return _cmdTagImage
-			End Get
-			Set(ByVal value As RelayCommand(Of tags_v01))
-				_cmdTagImage = value
-			End Set
-		End Property
 
 		Private Sub TagImage(ByVal v_tag As tags_v01)
 			If v_tag IsNot Nothing Then
@@ -199,7 +185,7 @@ Namespace HHHB3.ViewModel
 #End Region
 
 #Region "Persons"
-		Private WithEvents __persons As ObservableCollection(Of person_v01)
+		Private WithEvents __persons As ObservableCollection(Of person_v01) = New ObservableCollection(Of person_v01)
 		Public Property Persons() As ListCollectionView
 			Get
 				Return _Persons
@@ -279,14 +265,6 @@ Namespace HHHB3.ViewModel
 			End If
 		End Function
 
-		Public Property cmdPersonImage() As RelayCommand(Of person_v01)
-			Get
-				Return _cmdPersonImage
-			End Get
-			Set(ByVal value As RelayCommand(Of person_v01))
-				_cmdPersonImage = value
-			End Set
-		End Property
 
 		Private Sub PersonImage(ByVal v_person As person_v01)
 			If v_person IsNot Nothing Then
@@ -302,7 +280,7 @@ Namespace HHHB3.ViewModel
 #End Region
 
 #Region "Settings"
-		Private WithEvents __settings As ObservableCollection(Of settings)
+		Private WithEvents __settings As ObservableCollection(Of settings) = New ObservableCollection(Of settings)
 		Private Property Settings() As ListCollectionView
 			Get
 				Return _Settings
@@ -312,6 +290,7 @@ Namespace HHHB3.ViewModel
 			End Set
 		End Property
 
+		Private v_settingscurrent As settings
 		Public Property SettingsCurrent() As settings
 			Get
 				Return v_settingscurrent
@@ -392,50 +371,10 @@ Namespace HHHB3.ViewModel
 			End If
 		End Sub
 
-		Public Property cmdSaveSettings() As RelayCommand(Of Boolean)
-			Get
-				Return _cmdSaveSettings
-			End Get
-			Set(ByVal value As RelayCommand(Of Boolean))
-				_cmdSaveSettings = value
-			End Set
-		End Property
 
-		Public Property cmdCancelSettings() As RelayCommand
-			Get
-				Return _cmdCancelSettings
-			End Get
-			Set(ByVal value As RelayCommand)
-				_cmdCancelSettings = value
-			End Set
-		End Property
 
-		Public Property cmdGetDocumentPath() As RelayCommand
-			Get
-				Return _cmdGetDocumentPath
-			End Get
-			Set(ByVal value As RelayCommand)
-				_cmdGetDocumentPath = value
-			End Set
-		End Property
 
-		Public Property cmdGetDocumentWatchPath() As RelayCommand
-			Get
-				Return _cmdGetDocumentWatchPath
-			End Get
-			Set(ByVal value As RelayCommand)
-				_cmdGetDocumentWatchPath = value
-			End Set
-		End Property
 
-		Public Property cmdGetBackupPath() As RelayCommand
-			Get
-				Return _cmdGetBackupPath
-			End Get
-			Set(ByVal value As RelayCommand)
-				_cmdGetBackupPath = value
-			End Set
-		End Property
 
 		''' <summary>
 		''' The document type selects which of the three settings paths is read as the dialog's
@@ -485,7 +424,7 @@ Namespace HHHB3.ViewModel
 #End Region
 
 #Region "Receiver"
-		Private WithEvents __reveicer As ObservableCollection(Of receiver_v01)
+		Private WithEvents __reveicer As ObservableCollection(Of receiver_v01) = New ObservableCollection(Of receiver_v01)
 		Public Property Receivers() As ListCollectionView
 			Get
 				Return _Receivers
@@ -553,14 +492,6 @@ Namespace HHHB3.ViewModel
 			End Get
 			Set(ByVal value As List(Of AppThemeMenuData))
 				Me.m_AppThemes = value
-			End Set
-		End Property
-		Public Property AppIcons() As cls_imagesets_available
-			Get
-				Return Me._AppIcons
-			End Get
-			Set(ByVal value As cls_imagesets_available)
-				Me._AppIcons = value
 			End Set
 		End Property
 
@@ -692,7 +623,7 @@ Namespace HHHB3.ViewModel
 #End Region
 
 #Region "StatusC"
-		Private WithEvents __status As ObservableCollection(Of trans_status_v01)
+		Private WithEvents __status As ObservableCollection(Of trans_status_v01) = New ObservableCollection(Of trans_status_v01)
 		Public Property TransStatus() As ListCollectionView
 			Get
 				Return _TransStatus

@@ -38,16 +38,7 @@ Partial Public Class MainViewModel
     Inherits ViewModelBase
 
 #Region "shortcuts in application window"
-    Private _shortcut_keys As List(Of String)
 
-    Public Property shortcut_keys() As List(Of String)
-        Get
-            Return _shortcut_keys
-        End Get
-        Set(ByVal value As List(Of String))
-            _shortcut_keys = value
-        End Set
-    End Property
 
 #End Region
 
@@ -81,14 +72,6 @@ Partial Public Class MainViewModel
         Konto_set_stati_all()
     End Sub
 
-    Public Property cmdTransStatusImage As RelayCommand(Of trans_status_v01)
-        Get
-            Return _cmdTransStatusImage
-        End Get
-        Set(ByVal value As RelayCommand(Of trans_status_v01))
-            _cmdTransStatusImage = value
-        End Set
-    End Property
 
     Private Sub TransStatusImage(ByVal v_tt As trans_status_v01)
         If v_tt IsNot Nothing Then
@@ -142,43 +125,9 @@ Partial Public Class MainViewModel
 #End Region
 
 #Region "stack_transactions"
-    Private _cmdStackTransactionsExecute As RelayCommand
-    Private _cmdStackTransactionsItemReset As RelayCommand
 
-    Public Property StackTransactions() As cls_stacktransactiondefinition
-        Get
-            Return _StackTransactions
-        End Get
-        Set(ByVal value As cls_stacktransactiondefinition)
-            _StackTransactions = value
-        End Set
-    End Property
 
-    Public Property cmdStackTransactionsExecute As RelayCommand
-        Get
-            Return _cmdStackTransactionsExecute
-        End Get
-        Set(ByVal value As RelayCommand)
-            _cmdStackTransactionsExecute = value
-        End Set
-    End Property
-    Public Property cmdStackTransactionsItemReset As RelayCommand
-        Get
-            Return _cmdStackTransactionsItemReset
-        End Get
-        Set(ByVal value As RelayCommand)
-            _cmdStackTransactionsItemReset = value
-        End Set
-    End Property
 
-    Public Property cmdTransStackTagDelete As RelayCommand(Of transactions_stack)
-        Get
-            Return _cmdTransStackTagDelete
-        End Get
-        Set(ByVal value As RelayCommand(Of transactions_stack))
-            _cmdTransStackTagDelete = value
-        End Set
-    End Property
 
     ''' <summary>
     ''' Both stack commands are disabled when there is no stack or it is empty. With exactly one
@@ -217,7 +166,7 @@ Partial Public Class MainViewModel
 
 #Region "trans_typen"
 
-    Private WithEvents __typen As ObservableCollection(Of trans_typ_v01)
+    Private WithEvents __typen As ObservableCollection(Of trans_typ_v01) = New ObservableCollection(Of trans_typ_v01)
 
     Private _TransTypen As ListCollectionView
 
@@ -386,7 +335,7 @@ Partial Public Class MainViewModel
 
 #Region "busy"
 
-    Private v_isbusy As Boolean
+    Private v_isbusy As Boolean = True
     Public Property GlobalBusy() As Boolean
         Get
 
@@ -408,7 +357,7 @@ Partial Public Class MainViewModel
 
 #Region "Database"
 
-    Private _CurrentDatabasePath As String
+    Private _CurrentDatabasePath As String = mod_help.GetValueFromRegistryKey("db_lastused")
 
     Public ReadOnly Property CurrentDatabasePath() As String
         Get

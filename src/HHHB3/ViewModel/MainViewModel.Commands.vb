@@ -35,8 +35,8 @@ Partial Public Class MainViewModel
     End Sub
 #End Region
 #Region "Lastuseddbs"
-    Private fil_lastuseddbs As cls_filter_lastuseddb
-    Private WithEvents __LastUsedDBs As ObservableCollection(Of cls_lastdb)
+    Private fil_lastuseddbs As New cls_filter_lastuseddb
+    Private WithEvents __LastUsedDBs As New ObservableCollection(Of cls_lastdb)
 
     Private _LastUsedDBs_pinned As ListCollectionView
 
@@ -208,16 +208,7 @@ Partial Public Class MainViewModel
     End Sub
 #End Region
 #Region "database section"
-    Private _cmdNewDatabase As RelayCommand(Of String)
 
-    Public Property cmdNewDatabase As RelayCommand(Of String)
-        Get
-            Return _cmdNewDatabase
-        End Get
-        Set(value As RelayCommand(Of String))
-            _cmdNewDatabase = value
-        End Set
-    End Property
 
     ''' <summary>
     ''' The database file is not created here. Only the chosen path is stored as db_lastused, and
@@ -257,71 +248,17 @@ Partial Public Class MainViewModel
 
     End Sub
 
-    Private _cmdDatabaseSaveTo As RelayCommand(Of String)
 
-    Public Property cmdDatabaseSaveTo As RelayCommand(Of String)
-        Get
-            Return _cmdDatabaseSaveTo
-        End Get
-        Set(value As RelayCommand(Of String))
-            _cmdDatabaseSaveTo = value
-        End Set
-    End Property
 
-    Private _cmdOpenDatabase As RelayCommand(Of String)
 
-    Public Property cmdOpenDatabase As RelayCommand(Of String)
-        Get
-            Return _cmdOpenDatabase
-        End Get
-        Set(value As RelayCommand(Of String))
-            _cmdOpenDatabase = value
-        End Set
-    End Property
 
-    Private _cmdOpenDatabaseDirect As RelayCommand(Of cls_lastdb)
 
-    Public Property cmdOpenDatabaseDirect As RelayCommand(Of cls_lastdb)
-        Get
-            Return _cmdOpenDatabaseDirect
-        End Get
-        Set(value As RelayCommand(Of cls_lastdb))
-            _cmdOpenDatabaseDirect = value
-        End Set
-    End Property
 
-    Private _cmdAddDB2Fav As RelayCommand(Of cls_lastdb)
 
-    Public Property cmdAddDB2Fav As RelayCommand(Of cls_lastdb)
-        Get
-            Return _cmdAddDB2Fav
-        End Get
-        Set(value As RelayCommand(Of cls_lastdb))
-            _cmdAddDB2Fav = value
-        End Set
-    End Property
 
-    Private _cmdDeleteDBfromFav As RelayCommand(Of cls_lastdb)
 
-    Public Property cmdDeleteDBfromFav As RelayCommand(Of cls_lastdb)
-        Get
-            Return _cmdDeleteDBfromFav
-        End Get
-        Set(value As RelayCommand(Of cls_lastdb))
-            _cmdDeleteDBfromFav = value
-        End Set
-    End Property
 
-    Private _cmdDeleteDatabaseLU As RelayCommand(Of cls_lastdb)
 
-    Public Property cmdDeleteDatabaseLU As RelayCommand(Of cls_lastdb)
-        Get
-            Return _cmdDeleteDatabaseLU
-        End Get
-        Set(value As RelayCommand(Of cls_lastdb))
-            _cmdDeleteDatabaseLU = value
-        End Set
-    End Property
 
     Private Sub AddDB2Fav(v_db As cls_lastdb)
 
@@ -592,64 +529,14 @@ Partial Public Class MainViewModel
     End Sub
 #End Region
 #Region "balancer section"
-    Public Property cmdBalancerKontoAdd As RelayCommand(Of konto_v01)
-        Get
-            Return _cmdBalancerKontoAdd
-        End Get
-        Set(value As RelayCommand(Of konto_v01))
-            _cmdBalancerKontoAdd = value
-        End Set
-    End Property
-
-    Private _cmdBalancerKontoAddAll As RelayCommand
-
-    Public Property cmdBalancerKontoAddAll As RelayCommand
-        Get
-            Return _cmdBalancerKontoAddAll
-        End Get
-        Set(value As RelayCommand)
-            _cmdBalancerKontoAddAll = value
-        End Set
-    End Property
-
-    Public Property cmdBalancerPersonAdd As RelayCommand(Of person_v01)
-        Get
-            Return _cmdBalancerPersonAdd
-        End Get
-        Set(value As RelayCommand(Of person_v01))
-            _cmdBalancerPersonAdd = value
-        End Set
-    End Property
-
-    Private _cmdBalancerPersonAddAll As RelayCommand
-
-    Public Property cmdBalancerPersonAddAll As RelayCommand
-        Get
-            Return _cmdBalancerPersonAddAll
-        End Get
-        Set(value As RelayCommand)
-            _cmdBalancerPersonAddAll = value
-        End Set
-    End Property
 
 
-    Public Property cmdBalancerKontoRemove As RelayCommand(Of konto_v01)
-        Get
-            Return _cmdBalancerKontoRemove
-        End Get
-        Set(value As RelayCommand(Of konto_v01))
-            _cmdBalancerKontoRemove = value
-        End Set
-    End Property
 
-    Public Property cmdBalancerPersonRemove As RelayCommand(Of person_v01)
-        Get
-            Return _cmdBalancerPersonRemove
-        End Get
-        Set(value As RelayCommand(Of person_v01))
-            _cmdBalancerPersonRemove = value
-        End Set
-    End Property
+
+
+
+
+
 
     Private Sub BalancerKontoAdd(v_konto As konto_v01)
         If v_konto IsNot Nothing Then
@@ -667,27 +554,9 @@ Partial Public Class MainViewModel
 
     End Sub
 
-    Private _cmdBalancerExecute As RelayCommand
 
-    Public Property cmdBalancerExecute As RelayCommand
-        Get
-            Return _cmdBalancerExecute
-        End Get
-        Set(value As RelayCommand)
-            _cmdBalancerExecute = value
-        End Set
-    End Property
 
-    Private _cmdBalancerPrint As RelayCommand
 
-    Public Property cmdBalancerPrint As RelayCommand
-        Get
-            Return _cmdBalancerPrint
-        End Get
-        Set(value As RelayCommand)
-            _cmdBalancerPrint = value
-        End Set
-    End Property
 
     Private Sub BalancerKontoAddAll()
         With MenuBalancer

@@ -13,7 +13,7 @@ Namespace HHHB3.ViewModel
     Partial Public Class MainViewModel
         Inherits ViewModelBase
 
-        Private WithEvents __menucollection As ObservableCollection(Of Object)
+        Private WithEvents __menucollection As ObservableCollection(Of Object) = New ObservableCollection(Of Object)
 
         ''' <summary>
         ''' Builds a statement for an account or, when v_konto is Nothing, for the saved search, and

@@ -181,7 +181,7 @@ Partial Public Class MainViewModel
 
 #Region "Properties"
 
-    Private WithEvents __t2k As ObservableCollection(Of trans_2_kat)
+    Private WithEvents __t2k As New ObservableCollection(Of trans_2_kat)
 
     Private _Transactions As ListCollectionView
     Public Property Transactions As ListCollectionView
@@ -228,75 +228,11 @@ Partial Public Class MainViewModel
 
 #Region "Commands"
 
-    Private _cmdTransactionAdd As RelayCommand(Of Object())
-    Public Property cmdTransactionAdd As RelayCommand(Of Object())
-        Get
-            Return _cmdTransactionAdd
-        End Get
-        Set(value As RelayCommand(Of Object()))
-            _cmdTransactionAdd = value
-        End Set
-    End Property
 
-    Public Property cmdTransactionEdit As RelayCommand(Of transactions_v01)
-    Public Property cmdTransactionEditRibbon As RelayCommand(Of konto_v01)
-    Private _cmdTransactionsDeleteSearch As RelayCommand(Of IList(Of Object))
-    Public Property cmdTransactionsDeleteSearch As RelayCommand(Of IList(Of Object))
-        Get
-            Return _cmdTransactionsDeleteSearch
-        End Get
-        Set(value As RelayCommand(Of IList(Of Object)))
-            _cmdTransactionsDeleteSearch = value
-        End Set
-    End Property
-    Public Property cmdTransactionsDelete As RelayCommand(Of konto_v01)
 
-    Public Property cmdTransactionCatAdd As RelayCommand(Of transactions_v01)
-    Private _cmdTransactionCatDelete As RelayCommand(Of Object())
-    Public Property cmdTransactionCatDelete As RelayCommand(Of Object())
-        Get
-            Return _cmdTransactionCatDelete
-        End Get
-        Set(value As RelayCommand(Of Object()))
-            _cmdTransactionCatDelete = value
-        End Set
-    End Property
-    Private _cmdTransactionCatEdit As RelayCommand(Of Object())
-    Public Property cmdTransactionCatEdit As RelayCommand(Of Object())
-        Get
-            Return _cmdTransactionCatEdit
-        End Get
-        Set(value As RelayCommand(Of Object()))
-            _cmdTransactionCatEdit = value
-        End Set
-    End Property
 
-    Public Property cmdTransactionTagDelete As RelayCommand(Of trans_tag_v01)
 
-    Public Property cmdTransactionDocAdd As RelayCommand(Of transactions_v01)
-    Private _cmdTransactionDocDelete As RelayCommand(Of Object())
-    Public Property cmdTransactionDocDelete As RelayCommand(Of Object())
-        Get
-            Return _cmdTransactionDocDelete
-        End Get
-        Set(value As RelayCommand(Of Object()))
-            _cmdTransactionDocDelete = value
-        End Set
-    End Property
-    Public Property cmdTransactionDocShow As RelayCommand(Of documents_v01)
 
-    Public Property cmdTransactionSaveChanges As RelayCommand(Of transactions_v01)
-    Public Property cmdTransactionDuplicateRibbon As RelayCommand(Of konto_v01)
-    Private _cmdTransactionsChangeStatus As RelayCommand(Of Object())
-    Public Property cmdTransactionsChangeStatus As RelayCommand(Of Object())
-        Get
-            Return _cmdTransactionsChangeStatus
-        End Get
-        Set(value As RelayCommand(Of Object()))
-            _cmdTransactionsChangeStatus = value
-        End Set
-    End Property
-    Public Property cmdTransactionsMultiEdit As RelayCommand(Of konto_v01)
 
 #End Region
 
@@ -576,7 +512,7 @@ Partial Public Class MainViewModel
 
 #Region "Properties"
 
-    Private WithEvents __categories As ObservableCollection(Of category_v01)
+    Private WithEvents __categories As ObservableCollection(Of category_v01) = New ObservableCollection(Of category_v01)
 
     Private _Categories As ListCollectionView
     Public Property Categories As ListCollectionView
@@ -696,18 +632,6 @@ Partial Public Class MainViewModel
 
 #Region "Commands"
 
-    Private _cmdCategoryMainAdd As RelayCommand
-    Public Property cmdCategoryMainAdd As RelayCommand
-        Get
-            Return _cmdCategoryMainAdd
-        End Get
-        Set(value As RelayCommand)
-            _cmdCategoryMainAdd = value
-        End Set
-    End Property
-    Public Property cmdCategorySubAdd As RelayCommand(Of category_v01)
-    Public Property cmdCategoryImage As RelayCommand(Of category_v01)
-    Public Property cmdCategoryDelete As RelayCommand(Of category_v01)
 
 #End Region
 
