@@ -8,6 +8,10 @@ Public Class DatabaseFixture
     Public ReadOnly DbPath As String = NewDbPath()
 
     Public Sub New()
+        ' The program's classes run inside its WPF Application (theme colours are looked up there).
+        If Windows.Application.Current Is Nothing Then
+            Dim app As New Windows.Application()
+        End If
         mod_help.SetValueFromRegistryKey("db_lastused", DbPath)
         mod_dbhelper.set_db()
         ConfigReread()

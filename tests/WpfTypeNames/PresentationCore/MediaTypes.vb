@@ -1,9 +1,33 @@
 ' Test helper, not WPF: only the type names of PresentationCore that the tested classes mention; no behaviour.
+Namespace System.Windows
+    Public Enum Visibility
+        Visible
+        Hidden
+        Collapsed
+    End Enum
+End Namespace
+
 Namespace System.Windows.Media
+    Public Structure Color
+        Private v_argb As Integer
+    End Structure
+
+    Public NotInheritable Class Colors
+        Public Shared ReadOnly Property Black As Color
+    End Class
+
     Public MustInherit Class Brush
     End Class
 
     Public NotInheritable Class SolidColorBrush
         Inherits Brush
+
+        Public Sub New(color As Color)
+        End Sub
+    End Class
+End Namespace
+
+Namespace System.Windows.Media.Imaging
+    Public Class BitmapImage
     End Class
 End Namespace
