@@ -491,6 +491,16 @@ Partial Public Class transactions_v01
     End Function
 
 
+    ''' <summary>
+    ''' The signed amount as seen from the account (see get_transfer_totamount), or Nothing when
+    ''' the booking neither comes from nor goes to that account.
+    ''' </summary>
+    Public Function EffectiveAmountForKonto(v_konto As konto_v01) As Decimal?
+        If v_konto Is Nothing Then Return Nothing
+        If konto_id <> v_konto.kto_id AndAlso Not Nullable.Equals(to_konto_id, v_konto.kto_id) Then Return Nothing
+        Return get_transfer_totamount(v_konto.kto_id)
+    End Function
+
     Public ReadOnly Property short_comment As String
         Get
             ' A Nothing comment also compares equal to "" here.

@@ -164,7 +164,7 @@ Namespace HHHB3.ViewModel
             Else
 
                 ' A single selection opens its booking with no question.
-                TransactionEdit(DocumentsSelectedItems.First.nv_trans_2_doc_back)
+                TransactionEdit(DocumentsSelectedItems(0).nv_trans_2_doc_back)
 
             End If
 

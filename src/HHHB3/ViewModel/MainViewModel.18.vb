@@ -92,7 +92,7 @@ Namespace HHHB3.ViewModel
 
                 Dim mySettings = New MetroDialogSettings() With {.AffirmativeButtonText = "Ja", .NegativeButtonText = "Nein"}
 
-                Dim bln_result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, HHHB3.MainWindow), "Löschvorgang bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
+                Dim bln_result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, MainWindow), "Löschvorgang bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
 
 
                 If bln_result = MessageDialogResult.Affirmative _
@@ -151,7 +151,7 @@ Namespace HHHB3.ViewModel
 
                 Dim mySettings = New MetroDialogSettings() With {.AffirmativeButtonText = "Ja", .NegativeButtonText = "Nein"}
 
-                Dim bln_result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, HHHB3.MainWindow), "Vervielfältigung bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
+                Dim bln_result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, MainWindow), "Vervielfältigung bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
 
                 If bln_result = MessageDialogResult.Affirmative Then
 

@@ -86,7 +86,7 @@ Namespace HHHB3.ViewModel
                         MessageAdd(New message_v01("Wiederholungsbuchung Fehler", "Zeitspanne der Wiederholungsbuchung konnte nicht ermittelt werden", True, 1, 1, True))
                         msg.AppendLine("Zeitspanne der Wiederholungsbuchung konnte nicht ermittelt werden")
                         v_prgmsg_transrep_execute.SetMessage(msg.ToString)
-                        v_logger.Error("Timespan of TransRep is nothing occured in object booking id: " & objReference.trans_rep_id.ToString)
+                        cls_logger.v_logger.Error("Timespan of TransRep is nothing occured in object booking id: " & objReference.trans_rep_id.ToString)
                     Else
                         ' On the first run, catching up starts from the start date.
                         If objReference.faelligkeit = CDate("0:00:00") Then
@@ -257,7 +257,7 @@ Namespace HHHB3.ViewModel
                         dbo.SaveChanges()
                         If SettingsCurrent.basic_transaction_sound = True Then System.Media.SystemSounds.Beep.Play()
                     Else
-                        v_logger.Error("Transaction Consistency Check failed")
+                        cls_logger.v_logger.Error("Transaction Consistency Check failed")
                         Throw New Exception("Validierung der Transaktion fehlgeschlagen, um Fehler zu vermeiden wird das Programm beendet")
                     End If
                 End If

@@ -623,7 +623,7 @@ Partial Public Class MainViewModel
 
         GlobalBusy = True
         Dim thread As System.Threading.Thread
-        Dim threadstart As Threading.ThreadStart
+        Dim threadstart As System.Threading.ThreadStart
         threadstart = New System.Threading.ThreadStart(Sub() MenuAddDo(v_mobj))
         thread = New System.Threading.Thread(threadstart) With {.Name = "MenuAdd", .IsBackground = True, .Priority = System.Threading.ThreadPriority.Normal}
         thread.SetApartmentState(System.Threading.ApartmentState.STA)

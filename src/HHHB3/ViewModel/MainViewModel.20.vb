@@ -10,7 +10,6 @@ Imports machine_client_v01
 Imports System.Text
 Imports Microsoft.WindowsAPICodePack.Dialogs
 Imports System.Windows.Controls
-Imports System.Windows.Forms
 Imports LiveCharts.Geared
 Imports HHHB3.Messages
 Imports Microsoft.WindowsAPICodePack.Dialogs.Controls

@@ -522,7 +522,7 @@ Namespace HHHB3.ViewModel
 
                     For n As Integer = 0 To ids.Count - 1
                         Dim tmp As konto_v01
-                        tmp = (From k In Me.__konten Where k.id = CInt(ids(n))).FirstOrDefault
+                        tmp = (From k In Me.__konten Where k.kto_id = CInt(ids(n))).FirstOrDefault
                         If tmp IsNot Nothing Then
                             .ResultCapital.Add(New Tuple(Of String, String, Decimal)(tmp.nv_folder_2_konto_back.bezeichnung, tmp.bezeichnung, tmp.TotalamountTimeFrame(v_rep.date_start, v_rep.date_end, v_rep.positive)))
                         End If
@@ -554,7 +554,7 @@ Namespace HHHB3.ViewModel
 
                     For n As Integer = 0 To ids.Count - 1
                         Dim tmp As folder_v01
-                        tmp = (From k In Me.__folders Where k.id = CInt(ids(n))).FirstOrDefault
+                        tmp = (From k In Me.__folders Where k.fol_id = CInt(ids(n))).FirstOrDefault
                         If tmp IsNot Nothing Then
                             .ResultFolderTrans.Add(New Tuple(Of String, Decimal)(tmp.bezeichnung, tmp.TotalamountTimeFrame(v_rep.date_start, v_rep.date_end)))
                         End If
@@ -584,12 +584,12 @@ Namespace HHHB3.ViewModel
                     Dim positiv As Decimal = 0
                     Dim negativ As Decimal = 0
 
-                    ' Income is every transaction without a source account, and spending is every
-                    ' one without a target account. A transfer between two accounts has both set
-                    ' and counts in neither. Both date bounds are inclusive, and an empty match
-                    ' sums to 0.
-                    positiv = (From t In Me.__transactions Where Not t.konto_id_von.HasValue AndAlso t.date >= .date_start AndAlso t.date <= .date_end).Sum(Function(x) x.real_totamount)
-                    negativ = (From t In Me.__transactions Where Not t.konto_id_nach.HasValue AndAlso t.date >= .date_start AndAlso t.date <= .date_end).Sum(Function(x) x.real_totamount)
+                    ' Income is every transaction whose type adds (multiplier 1), and spending is
+                    ' every one whose type subtracts (multiplier -1). A transfer between two accounts
+                    ' (multiplier 0) counts in neither. Both date bounds are inclusive, and an empty
+                    ' match sums to 0.
+                    positiv = (From t In Me.__transactions Where t.nv_transtyp_trans_back.multiplier = 1 AndAlso t.datum >= .date_start AndAlso t.datum <= .date_end).Sum(Function(x) x.real_totamount)
+                    negativ = (From t In Me.__transactions Where t.nv_transtyp_trans_back.multiplier = -1 AndAlso t.datum >= .date_start AndAlso t.datum <= .date_end).Sum(Function(x) x.real_totamount)
 
                     chartval_pos.Add(Convert.ToDouble(positiv))
                     chartval_neg.Add(Convert.ToDouble(negativ))

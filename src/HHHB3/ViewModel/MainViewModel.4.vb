@@ -35,10 +35,10 @@ Namespace HHHB3.ViewModel
                 ' The ids are separated by semicolons. Ids that match no category are skipped, and
                 ' rows keep the order of the list. For example, "a;b;c" gives at most three rows,
                 ' in that order.
-                Dim arr_cat = v_rep.selected_category_ids.Split(";", StringSplitOptions.None)
+                Dim arr_cat = v_rep.selected_category_ids.Split({";"}, StringSplitOptions.None)
                 For i = 0 To arr_cat.Count - 1
                     Dim v_cat = (From c In __categories
-                                 Where c.guid = arr_cat(i) Select c).FirstOrDefault
+                                 Where c.cat_id = arr_cat(i) Select c).FirstOrDefault
 
                     ' Each row holds the parent category's name (or "" if there is none), the
                     ' category name and the amount.
@@ -141,10 +141,10 @@ Namespace HHHB3.ViewModel
                 Dim __columnseries As New ColumnSeries() With {.Title = "Empfänger Wert",
                                      .Fill = If(v_rep.positive = True, SettingsCurrent.color_pos_value_brush, SettingsCurrent.color_neg_value_brush)}
                 Dim __values As New ChartValues(Of Double)
-                Dim arr_recv = v_rep.selected_receiver_ids.Split(";", StringSplitOptions.None)
+                Dim arr_recv = v_rep.selected_receiver_ids.Split({";"}, StringSplitOptions.None)
                 For i = 0 To arr_recv.Count - 1
                     Dim v_receiv = (From c In __reveicer
-                                    Where c.guid = arr_recv(i) Select c).FirstOrDefault
+                                    Where c.rec_id = arr_recv(i) Select c).FirstOrDefault
 
                     If v_receiv IsNot Nothing Then .ResultFolderTrans.Add(New Tuple(Of String, Decimal)(v_receiv.bezeichnung, v_receiv.totamount_timespan_caluclator(v_rep.date_start, v_rep.date_end)))
 
@@ -235,10 +235,10 @@ Namespace HHHB3.ViewModel
                 Dim __columnseries As New ColumnSeries() With {.Title = "Personen Wert",
                                      .Fill = If(v_rep.positive = True, SettingsCurrent.color_pos_value_brush, SettingsCurrent.color_neg_value_brush)}
                 Dim __values As New ChartValues(Of Double)
-                Dim arr_persons = v_rep.selected_person_ids.Split(";", StringSplitOptions.None)
+                Dim arr_persons = v_rep.selected_person_ids.Split({";"}, StringSplitOptions.None)
                 For i = 0 To arr_persons.Count - 1
                     Dim v_person = (From c In __persons
-                                    Where c.guid = arr_persons(i) Select c).FirstOrDefault
+                                    Where c.pers_id = arr_persons(i) Select c).FirstOrDefault
 
                     If v_person IsNot Nothing Then .ResultFolderTrans.Add(New Tuple(Of String, Decimal)(v_person.bezeichnung, v_person.totamount_timespan_caluclator(v_rep.date_start, v_rep.date_end, CShort(If(v_rep.positive = True, 1, -1)))))
 

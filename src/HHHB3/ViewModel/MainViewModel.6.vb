@@ -221,7 +221,7 @@ Namespace HHHB3.ViewModel
                     If TransTempSelectedItems.Count = 1 Then
                         ' A single Nothing entry is the placeholder left by loading an empty
                         ' table. With two or more entries, no entry is checked for Nothing.
-                        If TransTempSelectedItems.FirstOrDefault Is Nothing Then
+                        If TransTempSelectedItems(0) Is Nothing Then
                             Return False
                         End If
                     End If

@@ -148,7 +148,7 @@ Namespace HHHB3.ViewModel
 			' Id 0 yields an empty string, but an unknown id yields Nothing, so callers must
 			' handle both results.
 			If vTagId = 0 Then Return String.Empty
-			Dim result = __tags.Where(Function(w As tags_v01) w.id = vTagId).FirstOrDefault
+			Dim result = __tags.Where(Function(w As tags_v01) w.tag_id = vTagId).FirstOrDefault
 			If result IsNot Nothing Then
 				Return result.bezeichnung
 			Else
@@ -163,7 +163,7 @@ Namespace HHHB3.ViewModel
 		Public Function GetTagSymbolById(ByVal vTagId As Integer) As Byte()
 			' Id 0 and an unknown id both yield Nothing.
 			If vTagId = 0 Then Return Nothing
-			Dim result = __tags.Where(Function(w As tags_v01) w.id = vTagId).FirstOrDefault
+			Dim result = __tags.Where(Function(w As tags_v01) w.tag_id = vTagId).FirstOrDefault
 			If result IsNot Nothing Then
 				Return result.symbol_ever
 			Else
@@ -243,7 +243,7 @@ Namespace HHHB3.ViewModel
 		Public Function GetPersonBezeichnungById(ByVal vPersId As Integer) As String
 			' Id 0 yields an empty string, but an unknown id yields Nothing.
 			If vPersId = 0 Then Return String.Empty
-			Dim result = __persons.Where(Function(w As person_v01) w.id = vPersId).FirstOrDefault
+			Dim result = __persons.Where(Function(w As person_v01) w.pers_id = vPersId).FirstOrDefault
 			If result IsNot Nothing Then
 				Return result.bezeichnung
 			Else
@@ -257,7 +257,7 @@ Namespace HHHB3.ViewModel
 		''' <param name="vPersId">ID der Person</param>
 		Public Function GetPersonSymbolById(ByVal vPersId As Integer) As Byte()
 			If vPersId = 0 Then Return Nothing
-			Dim result = __persons.Where(Function(w As person_v01) w.id = vPersId).FirstOrDefault
+			Dim result = __persons.Where(Function(w As person_v01) w.pers_id = vPersId).FirstOrDefault
 			If result IsNot Nothing Then
 				Return result.symbol_ever
 			Else

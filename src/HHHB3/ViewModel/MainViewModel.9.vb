@@ -93,7 +93,7 @@ Partial Public Class MainViewModel
             Return String.Empty
         Else
             Dim StatusByID = (From s In __status
-                              Where s.n_trans_status_id = vStatusId).FirstOrDefault
+                              Where s.status_id = vStatusId).FirstOrDefault
 
             If StatusByID Is Nothing Then
                 Return Nothing
@@ -112,7 +112,7 @@ Partial Public Class MainViewModel
             Return Nothing
         Else
             Dim StatusByID = (From s In __status
-                              Where s.n_trans_status_id = vStatusId).FirstOrDefault
+                              Where s.status_id = vStatusId).FirstOrDefault
 
             If StatusByID Is Nothing Then
                 Return Nothing
@@ -143,7 +143,7 @@ Partial Public Class MainViewModel
         End If
 
         If Me.StackTransactions.StackTransactions.Count() = 1 Then
-            For Each item In Me.StackTransactions.StackTransactions
+            For Each v_item In Me.StackTransactions.StackTransactions
                 If (TypeOf Me.StackTransactions.StackTransactions.CurrentItem Is transactions_stack) Then
                     ' do nothing
                 Else
@@ -298,7 +298,7 @@ Partial Public Class MainViewModel
             Return String.Empty
         Else
             Dim TypById = (From s In __typen
-                           Where s.n_trans_typ_id = vTypId).FirstOrDefault
+                           Where s.typ_id = vTypId).FirstOrDefault
 
             If TypById Is Nothing Then
                 Return Nothing
@@ -317,7 +317,7 @@ Partial Public Class MainViewModel
             Return Nothing
         Else
             Dim TypById = (From s In __typen
-                           Where s.n_trans_typ_id = vTypId).FirstOrDefault
+                           Where s.typ_id = vTypId).FirstOrDefault
 
             If TypById Is Nothing Then
                 Return Nothing

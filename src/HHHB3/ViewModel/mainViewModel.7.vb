@@ -67,7 +67,7 @@ Partial Public Class MainViewModel
     ''' </summary>
     Private Function TransactionsRepeatCanDeleteDuplicate() As Boolean
         If TransRepSelectedItems Is Nothing OrElse TransRepSelectedItems.Count = 0 Then Return False
-        If TransRepSelectedItems.Count = 1 AndAlso TransRepSelectedItems.FirstOrDefault Is Nothing Then Return False
+        If TransRepSelectedItems.Count = 1 AndAlso TransRepSelectedItems(0) Is Nothing Then Return False
 
         Return True
 
@@ -275,7 +275,7 @@ Partial Public Class MainViewModel
     Private Function transaction_consistency_checker(ByVal v_trans As transactions_v01) As Boolean
         If v_trans Is Nothing Then Return False
         ' An unknown type id returns False and leaves the transaction unchanged.
-        Dim lv_trans_typ = __typen.FirstOrDefault(Function(x) x.trans_typen_id = v_trans.transtyp_id)
+        Dim lv_trans_typ = __typen.FirstOrDefault(Function(x) x.typ_id = v_trans.transtyp_id)
         If lv_trans_typ Is Nothing Then Return False
 
         ' A multiplier of 0 keeps the target account and drops the receiver. Every other type
