@@ -18,7 +18,7 @@ Public Class frm_transaction_addedit
             Dim theDataGrid As DataGrid = DirectCast(sender, DataGrid)
             Dim vm As Global.HHHB3.HHHB3.ViewModel.MainViewModel = GalaSoft.MvvmLight.Ioc.SimpleIoc.Default.GetInstance(Of Global.HHHB3.HHHB3.ViewModel.MainViewModel)()
             If vm Is Nothing Then
-                v_logger.Error("dg_tags in frm_transaction_addedit could not retrieve Mainmodel")
+                cls_logger.v_logger.Error("dg_tags in frm_transaction_addedit could not retrieve Mainmodel")
                 e.Handled = True
             End If
             vm.cmdTransactionTagDelete.Execute(Me.dg_tags.SelectedItem)
