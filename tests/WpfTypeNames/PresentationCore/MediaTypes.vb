@@ -1,10 +1,21 @@
 ' Test helper, not WPF: only the type names of PresentationCore that the tested classes mention; no behaviour.
+' Mono has no PresentationCore; EF reads every type of the program, so each WPF type that a program class (or a stand-in it
+' uses) has as base or field type must exist here. A test failing with "expected class 'X' in assembly 'PresentationCore'"
+' names the next one.
 Namespace System.Windows
     Public Enum Visibility
         Visible
         Hidden
         Collapsed
     End Enum
+End Namespace
+
+Namespace System.Windows.Documents
+    Public MustInherit Class DocumentPaginator
+    End Class
+
+    Public Interface IDocumentPaginatorSource
+    End Interface
 End Namespace
 
 Namespace System.Windows.Media

@@ -1,4 +1,7 @@
 ' Test helper, not WPF: only the type names of PresentationFramework that the tested classes mention; no behaviour.
+' Mono has no PresentationFramework; EF reads every type of the program, so each WPF type that a program class (or a stand-in it
+' uses) has as base or field type must exist here. A test failing with "expected class 'X' in assembly 'PresentationFramework'"
+' names the next one.
 Namespace System.Windows
     ''' <summary>The program's classes run inside its Application; this one has no resources, so every lookup finds nothing.</summary>
     Public Class Application
@@ -20,6 +23,38 @@ Namespace System.Windows
     End Class
 
     Public Class Window
+    End Class
+
+    Public Class DataTemplate
+    End Class
+
+    Public Class ResourceDictionary
+    End Class
+End Namespace
+
+Namespace System.Windows.Controls
+    Public Class DataTemplateSelector
+    End Class
+
+    Public Class ComboBox
+    End Class
+
+    Public Class ContentPresenter
+    End Class
+
+    Public Class DataGrid
+    End Class
+
+    Public Class ProgressBar
+    End Class
+
+    Public Class TextBlock
+    End Class
+
+    Public Class TextBox
+    End Class
+
+    Public Class TreeView
     End Class
 End Namespace
 
