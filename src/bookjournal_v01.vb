@@ -228,7 +228,7 @@ Public Class bookjournal_v01
             ' There is no equality check here, so every assignment raises an event, even with the
             ' same list.
             m_SelectedObject = _user
-            NotifyPropertyChanged("SelectedObjects()")
+            NotifyPropertyChanged("SelectedObjects")
         End Set
     End Property
     Private m_SelectedObject As IList(Of bookjournal_entry_v01)
