@@ -921,9 +921,10 @@ Public Class savingtargets_v01
         End Set
     End Property
 
+    ' Ausgabenziele (track_income False) werden negativ gespeichert, darum reicht der Bereich unter 0.
     Private v_target_value As Decimal
     <Required>
-    <Range(0, 7.922816251426434E+28, ErrorMessage:="Zielbetrag muss angegeben sein")>
+    <Range(-7.922816251426434E+28, 7.922816251426434E+28, ErrorMessage:="Zielbetrag muss angegeben sein")>
     Public Property target_value() As Decimal
         Get
             Return v_target_value

@@ -1,9 +1,109 @@
+Imports System.Windows.Threading
+
 ''' <summary>
-''' PENDING (dashboard/documents area): Windows 10 style notification.
+''' Hinweisfenster im Stil der Windows 10 Benachrichtigungen: ein kleines Fenster unten rechts über
+''' der Taskleiste, das sich nach einigen Sekunden selbst schließt. Mehrere Hinweise stapeln sich
+''' nach oben.
 ''' </summary>
 Public Class cls_toaster_win10
-    Public Property ToastEnabled As Boolean
+
+    ''' <summary>
+    ''' Eingeschaltet, sobald das Objekt besteht; die Aufrufer prüfen den Schalter vor jedem
+    ''' define_toaster, so dass er die Hinweise abschaltet.
+    ''' </summary>
+    Public Property ToastEnabled As Boolean = True
+
+    ''' <summary>
+    ''' Anzeigedauer eines Hinweises.
+    ''' </summary>
+    Private Const toast_seconds As Integer = 5
+
+    ''' <summary>
+    ''' Die offenen Hinweise, von unten nach oben.
+    ''' </summary>
+    Private Shared ReadOnly open_toasts As New List(Of Window)
+
     Public Sub define_toaster(v_title As String, v_text As String, v_sound As Boolean, v_image As String)
-        Throw New NotImplementedException("PENDING")
+        If Application.Current Is Nothing Then Exit Sub
+        ' Fenster gehören dem UI-Thread; Aufrufe aus anderen Threads (Dateiüberwachung) werden
+        ' dorthin weitergereicht.
+        If Not Application.Current.Dispatcher.CheckAccess Then
+            Application.Current.Dispatcher.BeginInvoke(New Action(Sub() define_toaster(v_title, v_text, v_sound, v_image)))
+            Exit Sub
+        End If
+
+        Dim lv_panel As New StackPanel With {.Orientation = Orientation.Horizontal}
+        Dim lv_bitmap = toast_image(v_image)
+        If lv_bitmap IsNot Nothing Then
+            lv_panel.Children.Add(New Image With {.Source = lv_bitmap, .Width = 48, .Height = 48, .Margin = New Thickness(0, 0, 12, 0), .VerticalAlignment = VerticalAlignment.Top})
+        End If
+        Dim lv_texts As New StackPanel With {.Width = If(lv_bitmap Is Nothing, 300, 240)}
+        lv_texts.Children.Add(New TextBlock With {.Text = v_title, .FontWeight = FontWeights.Bold, .FontSize = 14, .Foreground = Brushes.White, .TextWrapping = TextWrapping.Wrap})
+        lv_texts.Children.Add(New TextBlock With {.Text = v_text, .FontSize = 12, .Foreground = Brushes.Gainsboro, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)})
+        lv_panel.Children.Add(lv_texts)
+
+        Dim lv_toast As New Window With {
+            .WindowStyle = WindowStyle.None,
+            .ResizeMode = ResizeMode.NoResize,
+            .ShowInTaskbar = False,
+            .ShowActivated = False,
+            .Topmost = True,
+            .SizeToContent = SizeToContent.WidthAndHeight,
+            .Background = New SolidColorBrush(Color.FromRgb(&H1F, &H1F, &H1F)),
+            .BorderBrush = Brushes.DimGray,
+            .BorderThickness = New Thickness(1),
+            .Content = New Border With {.Padding = New Thickness(16), .Child = lv_panel},
+            .Left = SystemParameters.WorkArea.Right,
+            .Top = SystemParameters.WorkArea.Bottom
+        }
+
+        Dim lv_timer As New DispatcherTimer With {.Interval = TimeSpan.FromSeconds(toast_seconds)}
+        AddHandler lv_timer.Tick, Sub()
+                                      lv_timer.Stop()
+                                      lv_toast.Close()
+                                  End Sub
+        ' Ein Klick schließt den Hinweis sofort.
+        AddHandler lv_toast.MouseLeftButtonUp, Sub() lv_toast.Close()
+        AddHandler lv_toast.Closed, Sub()
+                                        lv_timer.Stop()
+                                        open_toasts.Remove(lv_toast)
+                                        arrange_toasts()
+                                    End Sub
+        ' Die Größe steht erst nach dem Anzeigen fest, erst dann wird der Platz bestimmt.
+        AddHandler lv_toast.ContentRendered, Sub() arrange_toasts()
+
+        open_toasts.Add(lv_toast)
+        lv_toast.Show()
+        lv_timer.Start()
+
+        If v_sound Then System.Media.SystemSounds.Asterisk.Play()
     End Sub
+
+    ''' <summary>
+    ''' Setzt die offenen Hinweise von unten rechts nach oben übereinander.
+    ''' </summary>
+    Private Shared Sub arrange_toasts()
+        Const lv_gap As Double = 8
+        Dim lv_bottom = SystemParameters.WorkArea.Bottom - lv_gap
+        For Each lv_toast In open_toasts
+            lv_toast.Left = SystemParameters.WorkArea.Right - lv_toast.ActualWidth - lv_gap
+            lv_toast.Top = lv_bottom - lv_toast.ActualHeight
+            lv_bottom = lv_toast.Top - lv_gap
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Das Bild des Hinweises aus einem Dateipfad oder einer URI; Nothing, wenn keines angegeben ist
+    ''' oder es sich nicht laden lässt.
+    ''' </summary>
+    Private Shared Function toast_image(v_image As String) As ImageSource
+        If String.IsNullOrEmpty(v_image) Then Return Nothing
+        Try
+            Return New BitmapImage(New Uri(v_image, UriKind.RelativeOrAbsolute))
+        Catch ex As Exception
+            cls_logger.v_logger.Error("Toaster: Bild konnte nicht geladen werden: " & v_image & " " & ex.Message)
+            Return Nothing
+        End Try
+    End Function
+
 End Class
