@@ -471,7 +471,7 @@ Namespace HHHB3.ViewModel
             SavingTargets.AddNewItem(lv_target)
             SavingTargets.CommitNew()
             ' Ein unvollständiges Ziel bleibt ungespeichert, bis es mit "Bearbeiten" gültig gespeichert wird.
-            If lv_target.IsValid Then dbo.SaveChanges()
+            If SavingTargetErrors(lv_target).Count = 0 Then dbo.SaveChanges()
             SavingTargets.MoveCurrentTo(lv_target)
             SavingTargetRecalculate(lv_target)
         End Sub
@@ -485,10 +485,11 @@ Namespace HHHB3.ViewModel
             If lv_target Is Nothing Then Exit Sub
             If SavingTargets.IsEditingItem Then SavingTargets.CommitEdit()
 
-            If Not lv_target.IsValid Then
+            Dim lv_errors = SavingTargetErrors(lv_target)
+            If lv_errors.Count > 0 Then
                 Dim sb As New StringBuilder
                 sb.AppendLine("Das Ziel " & lv_target.bezeichnung & " kann nicht gespeichert werden:")
-                For Each lv_error In lv_target.Validate()
+                For Each lv_error In lv_errors
                     sb.AppendLine(lv_error.ErrorMessage)
                 Next
                 Await DialogManager.ShowMessageAsync(Application.Current.MainWindow, "Spar-/Ausgabenziel bearbeiten", sb.ToString)
@@ -500,6 +501,16 @@ Namespace HHHB3.ViewModel
             dbo.SaveChanges()
             SavingTargetRecalculate(lv_target)
         End Sub
+
+        ''' <summary>
+        ''' Alle Regeln der Attribute (auch Range), wie sie das Speichern prüft; IsValid prüft nur
+        ''' Required.
+        ''' </summary>
+        Private Function SavingTargetErrors(v_target As savingtargets_v01) As List(Of ComponentModel.DataAnnotations.ValidationResult)
+            Dim lv_errors As New List(Of ComponentModel.DataAnnotations.ValidationResult)
+            ComponentModel.DataAnnotations.Validator.TryValidateObject(v_target, New ComponentModel.DataAnnotations.ValidationContext(v_target, Nothing, Nothing), lv_errors, True)
+            Return lv_errors
+        End Function
 
         ''' <summary>
         ''' Löschen und Duplizieren brauchen eine Auswahl; eine Auswahl aus nur einem leeren Eintrag
@@ -699,30 +710,30 @@ Namespace HHHB3.ViewModel
                 Dim lv_group As New TableRowGroup
                 lv_table.RowGroups.Add(lv_group)
 
-                Dim lv_addrow = Sub(v_texts As String(), v_background As Brush, v_bold As Boolean)
-                                    Dim lv_row As New TableRow With {.Background = v_background}
-                                    For Each lv_text In v_texts
-                                        lv_row.Cells.Add(New TableCell(New Paragraph(New Run(lv_text)) With {
-                                                                       .FontSize = lv_fontsize_row,
-                                                                       .FontWeight = If(v_bold, FontWeights.Bold, FontWeights.Normal)}))
-                                    Next
-                                    lv_group.Rows.Add(lv_row)
-                                End Sub
-
-                lv_addrow({"Person", "Bezahlt", "Differenz"}, SettingsCurrent.color_background_header_brush, True)
+                BalancerPrintRow(lv_group, {"Person", "Bezahlt", "Differenz"}, SettingsCurrent.color_background_header_brush, True)
                 Dim lv_rownr = 1
                 For Each lv_result In .Results
-                    lv_addrow({lv_result.person.bezeichnung, FormatCurrency(lv_result.amount, 2), FormatCurrency(lv_result.difference, 2)},
+                    BalancerPrintRow(lv_group, {lv_result.person.bezeichnung, FormatCurrency(lv_result.amount, 2), FormatCurrency(lv_result.difference, 2)},
                               If(lv_rownr Mod 2 = 0, SettingsCurrent.color_background_justrow_brush, SettingsCurrent.color_background_oddrow_brush), False)
                     lv_rownr += 1
                 Next
-                lv_addrow({"Gesamt", FormatCurrency(.TotAmount, 2), ""}, SettingsCurrent.color_background_header_brush, True)
-                lv_addrow({"Durchschnitt", FormatCurrency(.Average, 2), ""}, SettingsCurrent.color_background_header_brush, True)
+                BalancerPrintRow(lv_group, {"Gesamt", FormatCurrency(.TotAmount, 2), ""}, SettingsCurrent.color_background_header_brush, True)
+                BalancerPrintRow(lv_group, {"Durchschnitt", FormatCurrency(.Average, 2), ""}, SettingsCurrent.color_background_header_brush, True)
                 lv_doc.Blocks.Add(lv_table)
             End With
 
             Dim lv_paginator As New DocumentPaginatorWrapper(CType(lv_doc, IDocumentPaginatorSource).DocumentPaginator, lv_pagesize, lv_margin)
             lv_dialog.PrintDocument(lv_paginator, "Abrechnung")
+        End Sub
+
+        Private Sub BalancerPrintRow(v_group As TableRowGroup, v_texts As String(), v_background As Brush, v_bold As Boolean)
+            Dim lv_row As New TableRow With {.Background = v_background}
+            For Each lv_text In v_texts
+                lv_row.Cells.Add(New TableCell(New Paragraph(New Run(lv_text))) With {
+                                 .FontSize = SettingsCurrent.row_fontsize,
+                                 .FontWeight = If(v_bold, FontWeights.Bold, FontWeights.Normal)})
+            Next
+            v_group.Rows.Add(lv_row)
         End Sub
 
 #End Region
