@@ -66,11 +66,16 @@ Namespace HHHB3.ViewModel
             Select Case e.Action
                 Case NotifyCollectionChangedAction.Add
                     For Each lv_widget As widgets_v01 In e.NewItems
-                        ' Neue Zeilen zeigen wie neue Berichte den laufenden Monat, Top-Listen 5 Einträge.
+                        ' Neue Zeilen zeigen wie neue Berichte den laufenden Monat, Top-Listen 5 Einträge,
+                        ' die Zielanzeige das erste Ziel.
                         If lv_widget.Id = 0 Then
                             lv_widget.para_date1 = New Date(Date.Today.Year, Date.Today.Month, 1)
                             lv_widget.para_date2 = lv_widget.para_date1.AddMonths(1).AddDays(-1)
-                            lv_widget.para_int1 = 5
+                            If lv_widget.widgettype_str = "cls_home_targetgauge" Then
+                                lv_widget.para_int1 = If(__savingtargets.Count > 0, __savingtargets(0).Id, 0)
+                            Else
+                                lv_widget.para_int1 = 5
+                            End If
                         End If
                         If find_single_widget(lv_widget) Is Nothing Then
                             Dim lv_tile = DashboardWidgetCreate(lv_widget)
@@ -144,7 +149,7 @@ Namespace HHHB3.ViewModel
 
             If Konten_Aktiv IsNot Nothing Then
                 Dim lv_values As New ChartValues(Of Double)
-                For Each lv_konto As konto_v01 In Konten_Aktiv
+                For Each lv_konto In Konten_Aktiv.OfType(Of konto_v01)
                     Dim lv_value = Convert.ToDouble(lv_konto.Totalamount)
                     Chart_Accounts_Labels.Add(lv_konto.bezeichnung)
                     lv_values.Add(lv_value)
