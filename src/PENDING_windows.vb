@@ -18,6 +18,9 @@ End Class
 Public Class frm_transactiontemplate_addedit : Inherits Window
     Public cmb_status, cmb_person, cmb_empf As New ComboBox
 End Class
+' The import of a bank statement (DataContext bookjournal_v01; a MetroWindow, ImportDo closes the active one).
+Public Class frm_bookjournal_import : Inherits MahApps.Metro.Controls.MetroWindow
+End Class
 Public Class DocumentPaginatorWrapper : Inherits DocumentPaginator
     Public Sub New(v_paginator As DocumentPaginator, v_pagesize As Size, v_margin As Size)
         Throw New NotImplementedException("PENDING")

@@ -155,7 +155,7 @@ Partial Public Class MainViewModel
     ''' </summary>
     Private __bj_import_definitions As New ObservableCollection(Of bookjournal_import_definition_v01)
 
-    Public ImportColumns As List(Of Tuple(Of String, String)) = New List(Of Tuple(Of String, String))
+    Public Property ImportColumns As List(Of Tuple(Of String, String)) = New List(Of Tuple(Of String, String))
 
 
 #End Region
@@ -190,13 +190,13 @@ Partial Public Class MainViewModel
     ''' Both characters are offered because either one can be the group separator, depending on the
     ''' format of the imported file.
     ''' </summary>
-    Public GroupSeparators As List(Of String) = New List(Of String)({".", ","})
+    Public Property GroupSeparators As List(Of String) = New List(Of String)({".", ","})
 
     ''' <summary>
     ''' The first entry is VB's escaped form of a single double quote, so the two offered qualifiers
     ''' are " and '.
     ''' </summary>
-    Public Textqualifier As List(Of String) = New List(Of String)({"""", "'"})
+    Public Property Textqualifier As List(Of String) = New List(Of String)({"""", "'"})
 #End Region
 
 #Region "Buchungen im Buchungsjournal bearbeiten"

@@ -196,7 +196,9 @@ Namespace HHHB3.ViewModel
                     If myLinkTransaction IsNot Nothing Then
                       myLinkTransaction.BeginEdit()
                       myLinkTransaction.nv_journal = myEntry
+                      myLinkTransaction.journal_id = myEntry.bje_id
                       myLinkTransaction.EndEdit()
+                      myEntry.trans_id = myLinkTransaction.trans_id
                       ' Changes are detected and saved for each link as it is made, so the links
                       ' are stored before the collected entries are passed to
                       ' JournalCreateTransactionBulk.
