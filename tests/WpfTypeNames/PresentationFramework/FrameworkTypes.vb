@@ -70,6 +70,11 @@ End Namespace
 
 Namespace System.Windows.Data
     Public Class CollectionView
+        Implements Collections.Specialized.INotifyCollectionChanged
+
+        ' A view is a collection the program's classes keep among their INotifyCollectionChanged (bookjournal_v01).
+        Public Event CollectionChanged As Collections.Specialized.NotifyCollectionChangedEventHandler Implements Collections.Specialized.INotifyCollectionChanged.CollectionChanged
+
         Public Overridable Property Filter As Predicate(Of Object)
 
         Public Overridable Function MoveCurrentToFirst() As Boolean
