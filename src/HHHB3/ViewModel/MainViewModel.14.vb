@@ -91,7 +91,7 @@ Partial Public Class MainViewModel
 
                         ' First throws if Budgets_Fokus has no entry for this scope; the label is
                         ' Item3 plus the period number, e.g. "<label> 3".
-                        Dim out_name As String = String.Concat(Me.Budgets_Fokus.Where(Function(x) x.Item1 = .budget_scope).First.Item3, " ", i.ToString)
+                        Dim out_name As String = String.Concat(Me.Budgets_Fokus.Where(Function(x) x.Item2 = .budget_scope).First.Item3, " ", i.ToString)
 
                         v_b2c.nv_budget2cat_2_value.Add(New budget2cat_2_value_v01 With {.scope_order = i,
                                                                                     .bezeichnung = out_name,
