@@ -1,0 +1,74 @@
+' Tests of the rules that searches, the period report and budgets rest on: how a search item shows its value,
+' a category's amount within a timespan, and the planned/booked sums of a budget category.
+
+Public Class SearchTests
+
+    Private Shared Function Booking(v_datum As Date, v_typ As String, v_amount As Decimal, v_cat As category_v01) As trans_2_kat
+        Dim l_trans As New transactions_v01 With {.datum = v_datum, .totamount = v_amount,
+                                                  .nv_transtyp_trans_back = New trans_typ_v01 With {.internal_name = v_typ, .multiplier = If(v_typ = "ein", 1S, -1S)}}
+        Dim l_t2k As New trans_2_kat With {.amount = v_amount, .nv_trans_t2k_back = l_trans, .nv_cat_trans2kat_back = v_cat}
+        v_cat.nv_cat_trans2kat.Add(l_t2k)
+        Return l_t2k
+    End Function
+
+    <Fact>
+    Public Sub SearchItemShowsDatesAndAmountsAsPrinted()
+        Dim l_date As New Date(2024, 3, 5, 14, 30, 0)
+        Assert.Equal(l_date.ToShortDateString, New searchitem_v01 With {.entity_str = "date", .search_value = l_date.ToString}.search_value_display)
+        Assert.Equal((1234.5D).ToString("N2"), New searchitem_v01 With {.entity_str = "value", .search_value = (1234.5D).ToString}.search_value_display)
+        ' A value that cannot be read, and any other field, show as entered.
+        Assert.Equal("morgen", New searchitem_v01 With {.entity_str = "date", .search_value = "morgen"}.search_value_display)
+        Assert.Equal("12", New searchitem_v01 With {.entity_str = "comment", .search_value = "12"}.search_value_display)
+        Assert.Null(New searchitem_v01 With {.entity_str = "value"}.search_value_display)
+    End Sub
+
+    <Fact>
+    Public Sub CategoryAmountOfATimespanIsIncomeMinusExpense()
+        Dim l_cat As New category_v01 With {.bezeichnung = "Lebensmittel"}
+        Booking(New Date(2024, 1, 1), "ein", 100D, l_cat)
+        Booking(New Date(2024, 1, 31), "aus", 30D, l_cat)
+        Booking(New Date(2024, 2, 1), "aus", 50D, l_cat)
+
+        ' Both bounds belong to the timespan.
+        Assert.Equal(70D, l_cat.totamount_timespan_caluclator(New Date(2024, 1, 1), New Date(2024, 1, 31)))
+        Assert.Equal(70D, l_cat.totamount_timespan)
+        Assert.Equal(-50D, l_cat.totamount_timespan_caluclator(New Date(2024, 2, 1), New Date(2024, 2, 29)))
+        ' An unset bound gives 0.
+        Assert.Equal(0D, l_cat.totamount_timespan_caluclator(Nothing, New Date(2024, 2, 29)))
+        Assert.Equal(0D, l_cat.totamount_timespan)
+
+        ' A row of the period report sums its periods.
+        Dim l_row As New cls_RepPeriodsCategory With {.bezeichnung = l_cat.fullname}
+        l_row.amounts.AddRange({70D, -50D})
+        Assert.Equal(20D, l_row.totamount)
+    End Sub
+
+    <Fact>
+    Public Sub BudgetCategorySumsPlannedAndBookedPerPeriod()
+        Dim l_cat As New category_v01 With {.bezeichnung = "Strom"}
+        Booking(New Date(2024, 1, 10), "aus", 80D, l_cat)
+        Booking(New Date(2024, 2, 10), "aus", 40D, l_cat)
+        Dim l_b2c As New budget_2_cat_v01 With {.income = False, .nv_category_2_budcat_back = l_cat}
+        Dim l_jan As New budget2cat_2_value_v01 With {.should_amount = 100D, .real_from = New Date(2024, 1, 1), .real_to = New Date(2024, 1, 31), .nv_budget_2_cat_back = l_b2c}
+        Dim l_feb As New budget2cat_2_value_v01 With {.should_amount = 0D, .real_from = New Date(2024, 2, 1), .real_to = New Date(2024, 2, 29), .nv_budget_2_cat_back = l_b2c}
+        Dim l_mar As New budget2cat_2_value_v01 With {.should_amount = 100D, .nv_budget_2_cat_back = l_b2c}
+        l_b2c.nv_budget2cat_2_value.Add(l_jan)
+        l_b2c.nv_budget2cat_2_value.Add(l_feb)
+        l_b2c.nv_budget2cat_2_value.Add(l_mar)
+
+        Assert.Equal(80D, l_jan.is_amount)
+        Assert.Equal(20D, l_jan.delta_amount)
+        ' Without a planned amount, or without bookings, there is no delta; unset period bounds book nothing.
+        Assert.Equal(0D, l_feb.delta_amount)
+        Assert.Equal(0D, l_mar.is_amount)
+        Assert.Equal(0D, l_mar.delta_amount)
+
+        Assert.Equal(200D, l_b2c.sum_soll)
+        Assert.Equal(120D, l_b2c.sum_ist)
+        ' Positive means better than planned: less spent, or more earned.
+        Assert.Equal(80D, l_b2c.sum_delta)
+        l_b2c.income = True
+        Assert.Equal(-80D, l_b2c.sum_delta)
+    End Sub
+
+End Class
