@@ -1265,6 +1265,7 @@ Partial Public Class MainViewModel
             ' this point.
             If SettingsCurrent.backup_onstartup Then
                 TrySplashMessage("Backup durchführen")
+                execute_backup()
             End If
         End If
 
