@@ -20,6 +20,8 @@ Namespace System.Windows
         Public Function FindResource(resourceKey As Object) As Object
             Return Nothing
         End Function
+
+        Public Property MainWindow As Window
     End Class
 
     Public Class Window
