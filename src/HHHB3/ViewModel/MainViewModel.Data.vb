@@ -451,11 +451,10 @@ Namespace HHHB3.ViewModel
             dbo.SaveChanges()
             SettingsApply()
 
+            If MenuCollection Is Nothing OrElse Not MenuCollection.Contains(SettingsCurrent) Then Exit Sub
             If p Then
-                If MenuCollection IsNot Nothing AndAlso MenuCollection.Contains(SettingsCurrent) Then
-                    MenuCollection.Remove(SettingsCurrent)
-                    MenuCurrentObject = MenuCollection.CurrentItem
-                End If
+                MenuCollection.Remove(SettingsCurrent)
+                MenuCurrentObject = MenuCollection.CurrentItem
             Else
                 SettingsCurrent.BeginEdit()
             End If
