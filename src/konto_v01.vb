@@ -575,7 +575,7 @@ Public Class konto_v01
         End Get
         Set(value As IList(Of transactions_v01))
             m_SelectedObject = value
-            NotifyPropertyChanged("SelectedObject()")
+            NotifyPropertyChanged("SelectedObject")
         End Set
     End Property
     Private m_SelectedObject As IList(Of transactions_v01)
