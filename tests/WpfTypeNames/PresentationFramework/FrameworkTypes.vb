@@ -32,6 +32,21 @@ Namespace System.Windows
 
     Public Class ResourceDictionary
     End Class
+
+    ''' <summary>transactions_v01 names it in an error path; the tests never reach it, and here there is no window to show.</summary>
+    Public Class MessageBox
+        Public Shared Function Show(messageBoxText As String) As MessageBoxResult
+            Throw New NotSupportedException("Test helper: no WPF message box under Mono")
+        End Function
+    End Class
+
+    Public Enum MessageBoxResult
+        None = 0
+        OK = 1
+        Cancel = 2
+        Yes = 6
+        No = 7
+    End Enum
 End Namespace
 
 Namespace System.Windows.Controls
