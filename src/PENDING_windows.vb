@@ -10,8 +10,6 @@ Public Class frm_messages : Inherits Window
 End Class
 Public Class frm_budcat_edit : Inherits Window
 End Class
-Public Class frm_budget_addedit : Inherits Window
-End Class
 Public Class frm_multiedit : Inherits Window
 End Class
 Public Class frm_widget_selector : Inherits Window

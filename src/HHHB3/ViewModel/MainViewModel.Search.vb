@@ -619,17 +619,12 @@ Namespace HHHB3.ViewModel
         End Sub
 
         Private Sub BudgetAdd()
-            Dim l_budget As New budget_v01 With {.budget_scope = "month"}
-            Dim l_win As New frm_budget_addedit With {.Title = "Budget hinzufügen",
-                                                      .DataContext = l_budget,
-                                                      .WindowStartupLocation = WindowStartupLocation.CenterScreen}
-            l_win.ShowDialog()
-            ' On cancel, the new budget is never added, so the context stays untouched.
-            If l_win.DialogResult = True Then
-                Budgets_Aktiv.AddNewItem(l_budget)
-                Budgets_Aktiv.CommitNew()
-                dbo.SaveChanges()
-            End If
+            Dim l_budget As New budget_v01 With {.bezeichnung = "Neues Budget", .budget_scope = "month"}
+            Budgets_Aktiv.AddNewItem(l_budget)
+            Budgets_Aktiv.CommitNew()
+            dbo.SaveChanges()
+            ' Name, dates and scope are edited on the budget's page.
+            MenuAdd(l_budget)
         End Sub
 
         ''' <summary>
@@ -639,21 +634,13 @@ Namespace HHHB3.ViewModel
             Return Budgets_Aktiv IsNot Nothing AndAlso Categories_Aktiv IsNot Nothing AndAlso Categories_Aktiv.Count > 0
         End Function
 
+        ''' <summary>
+        ''' The budget is edited on its page (name, comment, colour, dates and scope while changes_allowed);
+        ''' Speichern keeps the changes.
+        ''' </summary>
         Private Sub BudgetEdit(v_budget As budget_v01)
             If v_budget Is Nothing Then Exit Sub
-            ' The dialog edits the budget in place: ended and saved on OK, cancelled otherwise.
-            v_budget.BeginEdit()
-            Dim l_win As New frm_budget_addedit With {.Title = "Budget bearbeiten",
-                                                      .DataContext = v_budget,
-                                                      .WindowStartupLocation = WindowStartupLocation.CenterScreen}
-            l_win.ShowDialog()
-            If l_win.DialogResult = True Then
-                v_budget.EndEdit()
-                dbo.SaveChanges()
-                v_budget.notify_changes()
-            Else
-                v_budget.CancelEdit()
-            End If
+            MenuAdd(v_budget)
         End Sub
 
         ''' <summary>
