@@ -614,20 +614,15 @@ Partial Public Class MainViewModel
     End Function
 
     ''' <summary>
-    ''' Opening runs on a separate thread so the command returns at once, and GlobalBusy is raised
-    ''' before the thread starts. The thread is STA because WPF objects need a single-threaded
-    ''' apartment. It is a background thread so it does not keep the process alive on exit.
+    ''' Opening is queued on the UI thread's dispatcher so the command returns at once, and
+    ''' GlobalBusy is raised before. The page's views belong to the UI thread, which is why the
+    ''' opening runs there and not on a thread of its own.
     ''' </summary>
     Private Sub MenuAdd(ByVal v_mobj As Object)
         If v_mobj Is Nothing Then Return
 
         GlobalBusy = True
-        Dim thread As System.Threading.Thread
-        Dim threadstart As System.Threading.ThreadStart
-        threadstart = New System.Threading.ThreadStart(Sub() MenuAddDo(v_mobj))
-        thread = New System.Threading.Thread(threadstart) With {.Name = "MenuAdd", .IsBackground = True, .Priority = System.Threading.ThreadPriority.Normal}
-        thread.SetApartmentState(System.Threading.ApartmentState.STA)
-        thread.Start()
+        System.Windows.Application.Current.Dispatcher.BeginInvoke(New Action(Sub() MenuAddDo(v_mobj)))
     End Sub
 
     Private Sub MenuAddDo(ByVal v_mobj As Object)
@@ -769,6 +764,7 @@ Partial Public Class MainViewModel
             ContextBalancerActive = Visibility.Collapsed
         End If
 
+        GlobalBusy = False
     End Sub
 
 #End Region

@@ -197,8 +197,7 @@ Namespace HHHB3.ViewModel
         End Sub
 
         ''' <summary>
-        ''' Sorts an opened account's bookings, newest first. MenuAddDo runs on its own thread, so the view is sorted
-        ''' on the thread that owns it.
+        ''' Sorts an opened account's bookings, newest first, on the thread that owns the view.
         ''' </summary>
         Private Sub KontoSorterView(v_obj As Object)
             Dim v_konto = TryCast(v_obj, konto_v01)
