@@ -124,10 +124,10 @@ Class Application
         End If
 
         'call Dbhelper
-        Dim ret As DB_RETURN = set_db()
+        Dim ret As set_db_results = set_db()
 
         ' set_db can replace the database, which needs a fresh process to take effect.
-        If ret = DB_RETURN.set_new_restart Then
+        If ret = set_db_results.set_new_restart Then
             cls_logger.v_logger.Info("set_db returned with set_new_restart perform restart")
             ShutdownOrRestartApp(True)
         End If

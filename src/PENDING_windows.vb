@@ -1,7 +1,5 @@
 ' PENDING: placeholders so that the program compiles while the real windows are written
 ' (start issue: MainWindow; views issue: the dialogs). This file goes away with them.
-Public Class MainWindow : Inherits MahApps.Metro.Controls.MetroWindow
-End Class
 Public Class frm_folder_addedit : Inherits Window
 End Class
 Public Class frm_report_add : Inherits Window

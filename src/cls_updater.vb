@@ -1,6 +1,9 @@
 Imports System.Windows
 Imports updateSystemDotNet
 
+' In the namespace its callers name (Application.OnStartup: updateSystemDotNet.Controller.cls_updater).
+Namespace updateSystemDotNet.Controller
+
 ''' <summary>
 ''' Wraps the updateSystem.NET controller for checking and installing program updates.
 ''' </summary>
@@ -60,3 +63,5 @@ Public Class cls_updater
         updController.updateInteractive()
     End Sub
 End Class
+
+End Namespace
