@@ -481,17 +481,8 @@ Namespace HHHB3.ViewModel
                 v_journal.TimeFrameCurrent = v_timeframe.Id
             End If
 
-            Dim v_start As Date? = Nothing
-            If v_timeframe IsNot Nothing AndAlso v_timeframe.count > 0 Then
-                Select Case v_timeframe.scope
-                    Case "D"
-                        v_start = Date.Today.AddDays(-v_timeframe.count)
-                    Case "M"
-                        v_start = Date.Today.AddMonths(-v_timeframe.count)
-                    Case "Y"
-                        v_start = Date.Today.AddYears(-v_timeframe.count)
-                End Select
-            End If
+            ' The same time span as an account's view.
+            Dim v_start As Date? = konto_timeframe_start(v_timeframe, Date.Today)
             v_journal.SetShowDates(If(v_start.HasValue, v_start.Value.ToShortDateString, ""), "")
 
             Dim v_view As ListCollectionView = v_journal.vcBookJournalEntries
