@@ -6,33 +6,33 @@ Public Class ModelTests
 
     <Fact>
     Public Sub IsValidFollowsTheRequiredAttributes()
-        Dim person As New person_v01
-        Assert.False(person.IsValid())
-        Assert.False(person.IsValid("bezeichnung"))
-        Assert.Equal("Bezeichnung darf nicht leer sein", person.GetPropertyValidationError("bezeichnung"))
+        Dim folder As New folder_v01
+        Assert.False(folder.IsValid())
+        Assert.False(folder.IsValid("bezeichnung"))
+        Assert.Equal("Bezeichnung darf nicht leer sein", folder.GetPropertyValidationError("bezeichnung"))
 
-        person.bezeichnung = "Anna"
-        Assert.True(person.IsValid())
-        Assert.Null(person.GetPropertyValidationError("bezeichnung"))
+        folder.bezeichnung = "Haushalt"
+        Assert.True(folder.IsValid())
+        Assert.Null(folder.GetPropertyValidationError("bezeichnung"))
     End Sub
 
     <Fact>
     Public Sub CancelEditRestoresTheValuesOfBeginEdit()
-        Dim person As New person_v01 With {.bezeichnung = "Anna", .aktiv = True}
-        person.BeginEdit()
-        Assert.True(person.isinEdit)
-        person.bezeichnung = "Berta"
-        person.aktiv = False
-        person.CancelEdit()
-        Assert.False(person.isinEdit)
-        Assert.Equal("Anna", person.bezeichnung)
-        Assert.True(person.aktiv)
+        Dim folder As New folder_v01 With {.bezeichnung = "Haushalt", .aktiv = True}
+        folder.BeginEdit()
+        Assert.True(folder.isinEdit)
+        folder.bezeichnung = "Urlaub"
+        folder.aktiv = False
+        folder.CancelEdit()
+        Assert.False(folder.isinEdit)
+        Assert.Equal("Haushalt", folder.bezeichnung)
+        Assert.True(folder.aktiv)
 
-        person.BeginEdit()
-        person.bezeichnung = "Berta"
-        person.EndEdit()
-        person.CancelEdit()
-        Assert.Equal("Berta", person.bezeichnung)
+        folder.BeginEdit()
+        folder.bezeichnung = "Urlaub"
+        folder.EndEdit()
+        folder.CancelEdit()
+        Assert.Equal("Urlaub", folder.bezeichnung)
     End Sub
 
     <Fact>
