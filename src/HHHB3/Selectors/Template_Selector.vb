@@ -7,8 +7,8 @@ Namespace HHHB3.Selectors
     ''' <summary>
     ''' Holds one DataTemplate per page kind: accounts, journals, budgets, search, documents,
     ''' archive and each report view. Every template is a plain property filled in the XAML resource
-    ''' that creates this selector. SelectTemplate is not overridden in this class, so nothing here
-    ''' chooses among these templates by item type.
+    ''' that creates this selector. SelectTemplate picks the template from the runtime type of the
+    ''' open item, and for reports from their type key.
     ''' </summary>
     Public Class avalon_templateselector
         Inherits DataTemplateSelector
@@ -327,6 +327,84 @@ Namespace HHHB3.Selectors
             End Set
         End Property
         Private m_rep_periods As DataTemplate
+
+        ''' <summary>
+        ''' The item is an open page of MenuCollection. Reports share one class, so their type key
+        ''' (the Item1 of ReportsAvailable) picks the report template. Nothing, an unknown type and
+        ''' an unknown report key get StandardTemplate.
+        ''' </summary>
+        Public Overrides Function SelectTemplate(item As Object, container As DependencyObject) As DataTemplate
+
+            If item Is Nothing Then
+                Return StandardTemplate
+            End If
+
+            Select Case True
+                Case TypeOf item Is settings
+                    Return SettingsTemplate
+                Case TypeOf item Is cls_menuitem_verwaltung
+                    Return VerwaltungTemplate
+                Case TypeOf item Is cls_menuitem_home
+                    Return HomeTemplate
+                Case TypeOf item Is konto_v01
+                    Return KontoTemplate
+                Case TypeOf item Is bookjournal_v01
+                    Return KontoJournalTemplate
+                Case TypeOf item Is cls_menuitem_kontoreport
+                    Return KontoReportTemplate
+                Case TypeOf item Is searchdefinition_v01
+                    Return SearchTemplate
+                Case TypeOf item Is budget_v01
+                    Return BudgetTemplate
+                Case TypeOf item Is cls_menuitem_transrep_overview
+                    Return TransRepTemplate
+                Case TypeOf item Is cls_menuitem_transtemp_overview
+                    Return TransTempTemplate
+                Case TypeOf item Is cls_menuitem_transstack
+                    Return TransStackTemplate
+                Case TypeOf item Is cls_menuitem_documents
+                    Return DocumentsTemplate
+                Case TypeOf item Is cls_menuitem_archiv
+                    Return ArchivTemplate
+                Case TypeOf item Is cls_menuitem_balancer
+                    Return BalancerTemplate
+                Case TypeOf item Is cls_menuitem_savingtargets
+                    Return SavingTargetTemplate
+                Case TypeOf item Is report_base_v01
+                    ' The keys are those ReportDo switches on; rep_ein and rep_aus are the keys
+                    ' has_konto_selection knows.
+                    Select Case DirectCast(item, report_base_v01).type
+                        Case "rep_capital"
+                            Return RepCapitalTemplate
+                        Case "rep_foldertrans"
+                            Return RepFoldertransTemplate
+                        Case "rep_einaus"
+                            Return RepEinausTemplate
+                        Case "rep_ein"
+                            Return RepEinTemplate
+                        Case "rep_aus"
+                            Return RepAusTemplate
+                        Case "rep_cats"
+                            Return RepCatsTemplate
+                        Case "rep_topcats"
+                            Return RepTopCatsTemplate
+                        Case "rep_receiver"
+                            Return RepReceiverTemplate
+                        Case "rep_topreceiver"
+                            Return RepTopReceiverTemplate
+                        Case "rep_person"
+                            Return RepPersonTemplate
+                        Case "rep_topperson"
+                            Return RepTopPersonTemplate
+                        Case "rep_periods"
+                            Return RepPeriodsTemplate
+                        Case Else
+                            Return StandardTemplate
+                    End Select
+                Case Else
+                    Return StandardTemplate
+            End Select
+        End Function
 
     End Class
 
