@@ -30,3 +30,13 @@ Public Class DocumentPaginatorWrapper : Inherits DocumentPaginator
     Public Overrides Property PageSize As Size
     Public Overrides ReadOnly Property Source As IDocumentPaginatorSource
 End Class
+Namespace HHHB3.ViewModel
+    ' start issue: the locator behind the "Locator" resource; here only so that the converters and views compile.
+    Public Class ViewModelLocator
+        Public ReadOnly Property MainModel As MainViewModel
+            Get
+                Throw New NotImplementedException("PENDING")
+            End Get
+        End Property
+    End Class
+End Namespace
