@@ -1,7 +1,5 @@
 ' PENDING: placeholders so that the program compiles while the real windows are written
 ' (start issue: MainWindow; views issue: the dialogs). This file goes away with them.
-Public Class MainWindow : Inherits MahApps.Metro.Controls.MetroWindow
-End Class
 Public Class DocumentPaginatorWrapper : Inherits DocumentPaginator
     Public Sub New(v_paginator As DocumentPaginator, v_pagesize As Size, v_margin As Size)
         Throw New NotImplementedException("PENDING")
