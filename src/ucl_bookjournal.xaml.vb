@@ -3,7 +3,8 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 
 ''' <summary>
-''' View of an account's booking journal: the entries, the linking commands and the import.
+''' View of an account's booking journal: the entries and the linking commands; the import
+''' runs in frm_bookjournal_import.
 ''' </summary>
 Public Class ucl_bookjournal
 
