@@ -42,3 +42,15 @@ Namespace System.Windows.Media.Imaging
     Public Class BitmapImage
     End Class
 End Namespace
+
+Namespace System.Windows
+    ''' <summary>The views' drop handler (ucl_konto) keeps its event arguments in its async state.</summary>
+    Public Class DragEventArgs
+    End Class
+End Namespace
+
+Namespace System.Windows.Input
+    ''' <summary>The grids' delete handlers (ucl_verwaltung_*) keep their event arguments in their async state.</summary>
+    Public Class ExecutedRoutedEventArgs
+    End Class
+End Namespace

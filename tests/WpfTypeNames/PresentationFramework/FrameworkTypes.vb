@@ -73,6 +73,21 @@ Namespace System.Windows.Controls
 
     Public Class TreeView
     End Class
+
+    Public Class UserControl
+    End Class
+
+    Public Class Expander
+    End Class
+
+    Public Class ListBox
+    End Class
+
+    Public Class TabControl
+    End Class
+
+    Public Class DataGridRow
+    End Class
 End Namespace
 
 Namespace System.Windows.Shell
@@ -86,6 +101,17 @@ Namespace System.Windows.Documents
 End Namespace
 
 Namespace System.Windows.Data
+    ''' <summary>The program's converters implement these; the members are there only so that their implementations load.</summary>
+    Public Interface IValueConverter
+        Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object
+        Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object
+    End Interface
+
+    Public Interface IMultiValueConverter
+        Function Convert(values As Object(), targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object
+        Function ConvertBack(value As Object, targetTypes As Type(), parameter As Object, culture As Globalization.CultureInfo) As Object()
+    End Interface
+
     Public Class CollectionView
         Public Overridable Property Filter As Predicate(Of Object)
 
