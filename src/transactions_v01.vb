@@ -75,7 +75,7 @@ Partial Public Class transactions_v01
     ''' fails validation.
     ''' </summary>
     <Required>
-    <Range(GetType(DateTime), "1/1/1900", "31/12/9999", ErrorMessage:="Datum ist nicht gewählt oder ungültig")>
+    <Range(GetType(DateTime), "1900-01-01", "9999-12-31", ErrorMessage:="Datum ist nicht gewählt oder ungültig")>
     Public Property datum As Date
         Get
             Return v_datum

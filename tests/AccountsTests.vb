@@ -88,4 +88,29 @@ Public Class AccountsTests
         Assert.Equal(-25D, temp.real_totamount)
     End Sub
 
+    <Fact>
+    Public Sub BookingDatesAreCheckedUnderAnyCulture()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            ' Saving checks every attribute; the date range must read the same on an English system.
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            Dim trans As New transactions_v01 With {.datum = #2024-05-31#, .konto_id = 1, .transtyp_id = 1}
+            Dim rep As New transactions_repeat_v01 With {.datum = #2024-05-31#, .konto_id = 1, .transtyp_id = 1}
+            Assert.Empty(AttributeErrors(trans))
+            Assert.Empty(AttributeErrors(rep))
+            trans.datum = #1899-12-31#
+            rep.datum = #1899-12-31#
+            Assert.Equal({"Datum ist nicht gewählt oder ungültig"}, AttributeErrors(trans))
+            Assert.Equal({"Datum ist nicht gewählt oder ungültig"}, AttributeErrors(rep))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    Private Shared Function AttributeErrors(v_entity As Object) As String()
+        Dim results As New List(Of ComponentModel.DataAnnotations.ValidationResult)
+        ComponentModel.DataAnnotations.Validator.TryValidateObject(v_entity, New ComponentModel.DataAnnotations.ValidationContext(v_entity, Nothing, Nothing), results, True)
+        Return results.Select(Function(x) x.ErrorMessage).ToArray
+    End Function
+
 End Class
