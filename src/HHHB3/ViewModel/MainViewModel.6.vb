@@ -99,6 +99,8 @@ Namespace HHHB3.ViewModel
             __ttemp2k.Clear()
             dbo.m_transactions_template_v01.Load()
             dbo.m_transtemp_2_kat.Load()
+            ' The tag rows are tracked too, so removing a template from Local deletes them with it.
+            dbo.Set(Of transtemp_tag_v01)().Load()
             ' The WithEvents field is assigned the context's Local collection, so the Handles
             ' handler now follows the tracked entities. Templates added to or removed from the
             ' context show up in the view without a reload.
@@ -379,6 +381,8 @@ Namespace HHHB3.ViewModel
             __trep2k.Clear()
             dbo.m_transactions_repeat_v01.Load()
             dbo.m_transrep_2_kat.Load()
+            ' The tag rows are tracked too, so removing a series from Local deletes them with it.
+            dbo.Set(Of transrep_tag_v01)().Load()
             __transactions_repeat = dbo.m_transactions_repeat_v01.Local
             __trep2k = dbo.m_transrep_2_kat.Local
             Transactions_Repeat = New ListCollectionView(__transactions_repeat)

@@ -34,6 +34,8 @@ Namespace HHHB3.ViewModel
         Private Sub SearchesLoad()
             __searches.Clear()
             dbo.m_searchdefinition_v01.Load()
+            ' The items are tracked too, so removing a search from Local (SearchDelete) deletes them with it.
+            dbo.Set(Of searchitem_v01)().Load()
             __searches = dbo.m_searchdefinition_v01.Local
 
             Searches = New ListCollectionView(__searches)

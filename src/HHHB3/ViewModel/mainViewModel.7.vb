@@ -204,6 +204,8 @@ Partial Public Class MainViewModel
 
         dbo.m_transactions_v01.Load()
         dbo.m_trans_2_kat.Load()
+        ' The tag rows are tracked too, so deleting a booking deletes them with it.
+        dbo.m_trans_tag_v01.Load()
 
         ' Because the fields are WithEvents, assigning a new collection moves the
         ' CollectionChanged handler onto it.
