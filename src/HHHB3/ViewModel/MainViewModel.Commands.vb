@@ -472,8 +472,10 @@ Partial Public Class MainViewModel
 
             For Each f As System.IO.FileInfo In dir.GetFiles
                 ' The oldest backup is chosen by file creation time, not by the date in its name.
-                ' Only files directly in the backup folder are considered.
-                If f.Extension = ext AndAlso f.CreationTime < compare_date Then
+                ' Only files directly in the backup folder are considered. The extension is
+                ' compared as GetFiles counts it on Windows, without case, or a counted ".HHDB3" backup is
+                ' never picked and the loop never ends.
+                If String.Equals(f.Extension, ext, StringComparison.OrdinalIgnoreCase) AndAlso f.CreationTime < compare_date Then
                     compare_date = f.CreationTime
                     backupfile = f.FullName
                 End If
@@ -486,10 +488,10 @@ Partial Public Class MainViewModel
 
                 End If
             Catch ex As Exception
-                ' This message is not awaited. The loop goes on to recount files, and the new
-                ' backup is still written afterwards.
+                ' This message is not awaited. The rotation stops here (the file would fail again on
+                ' every pass), and the new backup is still written afterwards.
                 DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, MahApps.Metro.Controls.MetroWindow), "Backup-System", "Ältestes Backup konnte nicht gelöscht werden" & System.Environment.NewLine & "Backup wird dennoch erstellt, maximale Backupanzahl könnte überschritten werden")
-
+                Exit Do
             End Try
 
 
