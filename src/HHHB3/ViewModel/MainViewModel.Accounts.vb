@@ -735,9 +735,9 @@ Namespace HHHB3.ViewModel
         ''' </summary>
         Private Async Function add_lookup_direct(v_bezeichnung As String, v_new_item As Object, v_view As ListCollectionView,
                                                 v_art As String, v_neu As String, v_kein As String, v_ohne As String) As Task(Of Boolean)
-            ' An empty or missing name returns False without asking. Callers treat 0 as a booking
-            ' without this entry.
-            If String.IsNullOrEmpty(v_bezeichnung) Then Return False
+            ' An empty, blank or missing name returns False without asking (the entry's Required name
+            ' would refuse it on saving). Callers treat 0 as a booking without this entry.
+            If String.IsNullOrWhiteSpace(v_bezeichnung) Then Return False
 
             Dim msg As New Text.StringBuilder
             msg.AppendLine($"Wollen Sie {v_neu} {v_bezeichnung} anlegen?")
