@@ -157,12 +157,8 @@ Namespace HHHB3.ViewModel
             Konten_Aktiv = New ListCollectionView(__konten)
             Konten_Aktiv.Filter = New Predicate(Of Object)(AddressOf Filters.ObjAktiv)
             Konten_Inaktiv = New ListCollectionView(__konten)
-            Konten_Inaktiv.Filter = New Predicate(Of Object)(AddressOf KontoInaktiv)
+            Konten_Inaktiv.Filter = New Predicate(Of Object)(AddressOf Filters.FoldersInAktiv)
         End Sub
-
-        Private Function KontoInaktiv(item As Object) As Boolean
-            Return item IsNot Nothing AndAlso Not Filters.ObjAktiv(item)
-        End Function
 
         ''' <summary>
         ''' Also called directly with Nothing as event args after an account's aktiv changed (archive, restore), so e
@@ -185,7 +181,7 @@ Namespace HHHB3.ViewModel
                     Me.Konten_Inaktiv.MoveCurrentToPrevious()
                 End If
                 If Not (Me.Konten_Inaktiv.IsAddingNew OrElse Me.Konten_Inaktiv.IsEditingItem) Then
-                    Me.Konten_Inaktiv.Filter = AddressOf KontoInaktiv
+                    Me.Konten_Inaktiv.Filter = AddressOf Filters.FoldersInAktiv
                 End If
             End If
 
