@@ -46,9 +46,8 @@ Namespace HHHB3.ViewModel
 
 
         ''' <summary>
-        ''' Every new booking starts from these presets. Each CurrentItem must be non-null.
-        ''' Otherwise reading its id throws, and the presets already assigned above it stay changed
-        ''' while the rest keep their old values.
+        ''' Every new booking starts from these presets. A view without a current item (no
+        ''' active entry) gives the id 0.
         ''' </summary>
         Private Sub SetPresets()
             ' Date.Now includes the time of day, so the stored preset is never just a date. It
@@ -59,11 +58,11 @@ Namespace HHHB3.ViewModel
 
             ' The preset keeps only the id, not the receiver object. If the receiver is later
             ' removed from the view, the id stays set until SetPresets runs again.
-            preset_receiver_id = Receivers_Aktiv.CurrentItem.rec_id
+            preset_receiver_id = If(TryCast(Receivers_Aktiv.CurrentItem, receiver_v01)?.rec_id, 0)
 
 
-            preset_status_id = TransStatus_Aktiv.CurrentItem.status_id
-            preset_person_id = Persons_Aktiv.CurrentItem.pers_id
+            preset_status_id = If(TryCast(TransStatus_Aktiv.CurrentItem, trans_status_v01)?.status_id, 0)
+            preset_person_id = If(TryCast(Persons_Aktiv.CurrentItem, person_v01)?.pers_id, 0)
 
         End Sub
 

@@ -724,17 +724,17 @@ Partial Public Class MainViewModel
         End If
 
         If TypeOf v_mobj Is cls_menuitem_transstack Then
-            ' Each preset casts the CurrentItem of its view. A view without a current item yields
-            ' Nothing, and the member access then throws. MenuAddCanExecute only guarantees that
-            ' an active account exists.
+            ' Each preset takes the id of its view's CurrentItem. A view without a current item
+            ' (a new database has no category) gives 0, which means no preset. MenuAddCanExecute
+            ' only guarantees that an active account exists.
             With StackTransactions
                 .preset_date = Date.Now
-                .preset_konto_id = CType(Konten_Aktiv.CurrentItem, konto_v01).kto_id
-                .preset_person_id = CType(Persons_Aktiv.CurrentItem, person_v01).pers_id
-                .preset_receiver_id = CType(Receivers_Aktiv.CurrentItem, receiver_v01).rec_id
-                .preset_status_id = CType(TransStatus_Aktiv.CurrentItem, trans_status_v01).status_id
-                .preset_category_id = CType(Categories_Aktiv.CurrentItem, category_v01).cat_id
-                .preset_typ_id = CType(TransTypen.CurrentItem, trans_typ_v01).typ_id
+                .preset_konto_id = If(TryCast(Konten_Aktiv.CurrentItem, konto_v01)?.kto_id, 0)
+                .preset_person_id = If(TryCast(Persons_Aktiv.CurrentItem, person_v01)?.pers_id, 0)
+                .preset_receiver_id = If(TryCast(Receivers_Aktiv.CurrentItem, receiver_v01)?.rec_id, 0)
+                .preset_status_id = If(TryCast(TransStatus_Aktiv.CurrentItem, trans_status_v01)?.status_id, 0)
+                .preset_category_id = If(TryCast(Categories_Aktiv.CurrentItem, category_v01)?.cat_id, 0)
+                .preset_typ_id = If(TryCast(TransTypen.CurrentItem, trans_typ_v01)?.typ_id, 0)
             End With
 
             ContextTransStackActive = Visibility.Visible
