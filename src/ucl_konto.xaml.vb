@@ -17,10 +17,12 @@ Partial Public Class ucl_konto
 
         If Not die_entry Is Nothing Then die_entry.BeginEdit()
 
-        ' The DataContext must be a ContentPresenter holding a konto_v01, or this cast throws.
-        ' SelectedObject gets every selected row as a list, which is empty when nothing is
-        ' selected.
-        DirectCast(DirectCast(Me.DataContext, ContentPresenter).Content, konto_v01).SelectedObject = dg_transactions.SelectedItems.Cast(Of transactions_v01).ToList()
+        ' The DataContext is the ContentPresenter of the open page. The main window shows every
+        ' page in the same presenter, so when another page is chosen its Content is no longer an
+        ' account while this grid empties; then nothing is handed on. SelectedObject gets every
+        ' selected row as a list, which is empty when nothing is selected.
+        Dim v_konto = TryCast(TryCast(Me.DataContext, ContentPresenter)?.Content, konto_v01)
+        If v_konto IsNot Nothing Then v_konto.SelectedObject = dg_transactions.SelectedItems.Cast(Of transactions_v01).ToList()
     End Sub
 
     Public Sub New()
