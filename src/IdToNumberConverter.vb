@@ -298,10 +298,11 @@ Public Class multi_converter_amount
         If values(1) Is Nothing Then Return String.Empty
         If values(2) Is Nothing Then Return String.Empty
 
-        ' values(1) must be a transactions_v01 and values(2) a konto_v01. Other types become
-        ' Nothing and fail below.
+        ' values(1) must be a transactions_v01 and values(2) a konto_v01. Anything else, such as
+        ' DependencyProperty.UnsetValue while a binding is not resolved yet, gives an empty text.
         Dim v_tag_old As transactions_v01 = TryCast(values(1), transactions_v01)
         Dim b_konto As konto_v01 = TryCast(values(2), konto_v01)
+        If v_tag_old Is Nothing OrElse b_konto Is Nothing Then Return String.Empty
 
         ' Without a transaction type the result is the Integer 0 rather than a formatted string.
         If v_tag_old.nv_transtyp_trans_back Is Nothing Then Return 0
@@ -344,11 +345,14 @@ Public Class multi_converter_amount_color
         Dim color_pos_brush As Brush = v_vm.SettingsCurrent.color_pos_value_brush
         Dim color_neg_brush As Brush = v_vm.SettingsCurrent.color_neg_value_brush
 
-        Dim d_tag = CType(values(0), transactions_v01)
-        Dim b_konto As konto_v01 = CType(values(1), konto_v01)
+        Dim d_tag = TryCast(values(0), transactions_v01)
+        Dim b_konto As konto_v01 = TryCast(values(1), konto_v01)
+        ' Anything but a booking and an account (e.g. DependencyProperty.UnsetValue while a binding
+        ' is not resolved yet), or a booking without type, gives no brush.
+        If d_tag Is Nothing OrElse b_konto Is Nothing OrElse d_tag.nv_transtyp_trans_back Is Nothing Then Return Nothing
 
         ' Same sign rule as multi_converter_amount: -1 negative, 1 positive, otherwise negative
-        ' only on the booking account. nv_transtyp_trans_back must be set here.
+        ' only on the booking account.
         Select Case d_tag.nv_transtyp_trans_back.multiplier
 
             Case -1
@@ -380,8 +384,11 @@ Public Class multi_converter_amount_transrep
         If values(1) Is Nothing Then Return String.Empty
         If parameter Is Nothing Then Return String.Empty
 
-        Dim d_tag = CType(values(0), transactions_repeat_v01)
-        Dim b_konto As konto_v01 = CType(values(1), konto_v01)
+        Dim d_tag = TryCast(values(0), transactions_repeat_v01)
+        Dim b_konto As konto_v01 = TryCast(values(1), konto_v01)
+        ' Anything else (e.g. DependencyProperty.UnsetValue while a binding is not resolved yet) or
+        ' a booking without type gives empty text.
+        If d_tag Is Nothing OrElse b_konto Is Nothing OrElse d_tag.transtyp Is Nothing Then Return String.Empty
         ' The parameter picks the column: -1 shows only the negative side, 1 only the positive
         ' side, anything else always gives empty text. It must parse as a 16-bit number.
         Dim i_real_neutral As Integer = System.Convert.ToInt16(parameter.ToString)
@@ -481,6 +488,8 @@ Public Class cls_value_to_color
         ' values(1) - switch_positiv
         ' values(2) - switch_negativ
         If values Is Nothing OrElse parameter Is Nothing Then Return Nothing
+        ' A binding not resolved yet passes DependencyProperty.UnsetValue; then there is no brush.
+        If values.Contains(DependencyProperty.UnsetValue) Then Return Nothing
 
         ' Needs at least three values: amount, positive brush, negative brush. A Nothing amount
         ' becomes 0 and a non-numeric one throws.
