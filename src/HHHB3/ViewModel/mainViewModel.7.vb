@@ -598,7 +598,7 @@ Partial Public Class MainViewModel
             If Not Me.Categories_MainCats_All.MoveCurrentToNext Then
                 Me.Categories_MainCats_All.MoveCurrentToPrevious()
             End If
-            If Not Me.Categories_MainCats_All.IsAddingNew Or Me.Categories_MainCats_All.IsEditingItem Then
+            If Not (Me.Categories_MainCats_All.IsAddingNew OrElse Me.Categories_MainCats_All.IsEditingItem) Then
                 ' Assigning the filter again re-runs it, so items whose aktiv state changed move
                 ' in or out of the view. A refresh during an AddNew or EditItem transaction throws
                 ' InvalidOperationException.
