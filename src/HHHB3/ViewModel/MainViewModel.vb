@@ -454,8 +454,8 @@ Namespace HHHB3.ViewModel
         End Sub
 
         ''' <summary>
-        ''' Starts one thread per account at once and returns without waiting, so StatusAmounts may
-        ''' still be filling after this returns.
+        ''' Queues one run per account and returns without waiting, so StatusAmounts may still be
+        ''' filling after this returns.
         ''' </summary>
         Private Sub Konto_set_stati_all()
 
@@ -501,18 +501,14 @@ Namespace HHHB3.ViewModel
         End Function
 
         ''' <summary>
-        ''' The statistics run on a separate thread so the caller is not held up. IsBackground lets
-        ''' the process end without waiting for it. The Boolean result is discarded, so a failure
+        ''' The statistics are queued on the UI thread's dispatcher so the caller is not held up.
+        ''' They run there because StatusAmounts is bound in the account view and the lazy loading
+        ''' of the context belongs to that thread. The Boolean result is discarded, so a failure
         ''' shows only in the log.
         ''' </summary>
         Private Sub Konto_set_stati(ByVal v_konto As konto_v01)
-            'Lädt die Statistik-Werte für ein Konto als ThreadStart
-            Dim l_ts As New System.Threading.ThreadStart(Sub() Konto_set_stati_do(v_konto))
-            Dim l_t = New System.Threading.Thread(l_ts) With {
-                    .IsBackground = True, .Name = "Konto_set_stati"
-                }
-            ' Start the thread.
-            l_t.Start()
+            'Lädt die Statistik-Werte für ein Konto
+            dispatcher.BeginInvoke(New Action(Sub() Konto_set_stati_do(v_konto)))
         End Sub
 
     End Class
