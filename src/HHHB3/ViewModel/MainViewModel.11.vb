@@ -23,8 +23,7 @@ Namespace HHHB3.ViewModel
 
 #Region "declaration"
         ''' <summary>
-        ''' This field has no initializer. It must be assigned before CheckToasterLambda runs, or
-        ''' reading ToastEnabled throws.
+        ''' Created with the view model, so CheckToasterLambda can always read ToastEnabled.
         ''' </summary>
         Dim ctoast As cls_toaster_win10 = New cls_toaster_win10
 #End Region

@@ -761,7 +761,7 @@ Namespace HHHB3.ViewModel
         ''' </summary>
         Private Sub DocumentsFilterView(p As cls_timeframe)
             If p Is Nothing OrElse DocumentsView Is Nothing Then Exit Sub
-            ' MenuAddDo ruft dies aus seinem eigenen Thread; die Ansicht gehört dem UI-Thread.
+            ' Die Ansicht gehört dem UI-Thread; ein Aufruf von einem anderen Thread wird dorthin gegeben.
             If Not DocumentsView.Dispatcher.CheckAccess Then
                 DocumentsView.Dispatcher.Invoke(Sub() DocumentsFilterView(p))
                 Exit Sub

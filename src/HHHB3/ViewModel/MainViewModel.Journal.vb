@@ -466,8 +466,8 @@ Namespace HHHB3.ViewModel
         ''' <summary>
         ''' p enthält das Journal und den Zeitraum (cls_timeframe aus TimeFramesView); ohne Zeitraum gilt der des
         ''' Journals (TimeFrameCurrent). Gezeigt werden die Einträge seit count Einheiten von scope vor heute
-        ''' (count 0: alle), mit ShowUnlinkedOnly nur die noch nicht verknüpften. MenuAddDo ruft dies auf seinem
-        ''' eigenen Thread, deshalb wird die Ansicht auf ihrem Thread gefiltert.
+        ''' (count 0: alle), mit ShowUnlinkedOnly nur die noch nicht verknüpften. Die Ansicht wird auf ihrem Thread
+        ''' gefiltert.
         ''' </summary>
         Private Sub JournalFilter(p As Object())
             If p Is Nothing Then Exit Sub
