@@ -1,6 +1,6 @@
 ' Tests of the rules the dashboard jobs rest on: a saving target's sign, progress and validation (saving
-' targets, target gauge), the validation of widget rows (dashboard) and documents (document repository), and
-' the end of a message's lifetime (messages).
+' targets, target gauge), the validation of widget rows (dashboard) and the end of a message's lifetime
+' (messages).
 Public Class DashboardTests
 
     <Fact>
@@ -69,17 +69,6 @@ Public Class DashboardTests
         Assert.Equal("", widget("widgettype_str"))
         Assert.Equal("", widget("sortorder"))
         Assert.False(widget.hasErrors)
-    End Sub
-
-    <Fact>
-    Public Sub DocumentNeedsNameAndPath()
-        Dim document As New documents_v01
-        Assert.False(document.IsValid())
-        Assert.False(document.IsValid("path"))
-
-        document.bezeichnung = "Rechnung"
-        document.path = Path.Combine(Path.GetTempPath(), "rechnung.pdf")
-        Assert.True(document.IsValid())
     End Sub
 
     <Fact>

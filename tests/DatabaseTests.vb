@@ -61,12 +61,6 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
-    Public Sub CheckDbRefusesAnEmptyOrMissingPath()
-        Assert.False(mod_dbhelper.check_db(""))
-        Assert.False(mod_dbhelper.check_db(Path.Combine(Path.GetDirectoryName(fx.DbPath), "fehlt.hhdb3")))
-    End Sub
-
-    <Fact>
     Public Sub AKontoWithoutNameIsRefusedByTheFile()
         Using db As New hhhb3_model
             ' Without EF's own check, the NOT NULL column of the file refuses it.

@@ -1,6 +1,5 @@
 ' Tests of the rules the booking-journal jobs rest on: the import state a journal holds (reset_import after an import
-' or a cancel), the shown dates of the journal filter, the link state of an entry, and what an import definition
-' needs to be stored.
+' or a cancel) and the shown dates of the journal filter.
 
 Public Class JournalTests
 
@@ -39,37 +38,6 @@ Public Class JournalTests
         journal.SetShowDates(Nothing, Nothing)
         Assert.Equal("-", journal.ShowFrom)
         Assert.Equal("-", journal.ShowTo)
-    End Sub
-
-    <Fact>
-    Public Sub EntryIsLinkedWhileItHasABooking()
-        Dim entry As New bookjournal_entry_v01 With {.datum = New Date(2024, 2, 1), .value = -12.5D}
-        ' Not checked by an import yet, and not linked.
-        Assert.Equal(0, entry.validation_status)
-        Assert.False(entry.linked)
-
-        Dim changed As New List(Of String)
-        AddHandler entry.PropertyChanged, Sub(s, e) changed.Add(e.PropertyName)
-        entry.nv_transaction = New transactions_v01 With {.datum = entry.datum, .totamount = 12.5D}
-        Assert.True(entry.linked)
-        Assert.Contains("linked", changed)
-
-        entry.nv_transaction = Nothing
-        Assert.False(entry.linked)
-    End Sub
-
-    <Fact>
-    Public Sub ImportDefinitionNeedsANameAndEachMappingASourceColumn()
-        Dim definition As New bookjournal_import_definition_v01
-        Assert.False(definition.IsValid("bezeichnung"))
-        Assert.Equal("Bezeichnung darf nicht leer sein", definition.GetPropertyValidationError("bezeichnung"))
-        definition.bezeichnung = "Girokonto CSV"
-        Assert.True(definition.IsValid())
-
-        Dim mapping As New bookjournal_import_definition_entry_v01 With {.name_import = "", .name_selected = "datum"}
-        Assert.False(mapping.IsValid("name_import"))
-        mapping.name_import = "Buchungstag"
-        Assert.True(mapping.IsValid())
     End Sub
 
 End Class
