@@ -348,11 +348,11 @@ Public Class multi_converter_amount_color
         Dim d_tag = TryCast(values(0), transactions_v01)
         Dim b_konto As konto_v01 = TryCast(values(1), konto_v01)
         ' Anything but a booking and an account (e.g. DependencyProperty.UnsetValue while a binding
-        ' is not resolved yet), or a booking without type, gives no brush.
-        If d_tag Is Nothing OrElse b_konto Is Nothing OrElse d_tag.nv_transtyp_trans_back Is Nothing Then Return Nothing
+        ' is not resolved yet) gives no brush.
+        If d_tag Is Nothing OrElse b_konto Is Nothing Then Return Nothing
 
         ' Same sign rule as multi_converter_amount: -1 negative, 1 positive, otherwise negative
-        ' only on the booking account.
+        ' only on the booking account. nv_transtyp_trans_back must be set here.
         Select Case d_tag.nv_transtyp_trans_back.multiplier
 
             Case -1
@@ -386,9 +386,9 @@ Public Class multi_converter_amount_transrep
 
         Dim d_tag = TryCast(values(0), transactions_repeat_v01)
         Dim b_konto As konto_v01 = TryCast(values(1), konto_v01)
-        ' Anything else (e.g. DependencyProperty.UnsetValue while a binding is not resolved yet) or
-        ' a booking without type gives empty text.
-        If d_tag Is Nothing OrElse b_konto Is Nothing OrElse d_tag.transtyp Is Nothing Then Return String.Empty
+        ' Anything else (e.g. DependencyProperty.UnsetValue while a binding is not resolved yet) gives
+        ' empty text.
+        If d_tag Is Nothing OrElse b_konto Is Nothing Then Return String.Empty
         ' The parameter picks the column: -1 shows only the negative side, 1 only the positive
         ' side, anything else always gives empty text. It must parse as a 16-bit number.
         Dim i_real_neutral As Integer = System.Convert.ToInt16(parameter.ToString)

@@ -2,8 +2,7 @@ Imports System.Windows.Threading
 
 ''' <summary>
 ''' Hinweisfenster im Stil der Windows 10 Benachrichtigungen: ein kleines Fenster unten rechts über
-''' der Taskleiste, das sich nach einigen Sekunden selbst schließt. Mehrere Hinweise stapeln sich
-''' nach oben.
+''' der Taskleiste, das sich nach einigen Sekunden selbst schließt.
 ''' </summary>
 Public Class cls_toaster_win10
 
@@ -17,11 +16,6 @@ Public Class cls_toaster_win10
     ''' Anzeigedauer eines Hinweises.
     ''' </summary>
     Private Const toast_seconds As Integer = 5
-
-    ''' <summary>
-    ''' Die offenen Hinweise, von unten nach oben.
-    ''' </summary>
-    Private Shared ReadOnly open_toasts As New List(Of Window)
 
     Public Sub define_toaster(v_title As String, v_text As String, v_sound As Boolean, v_image As String)
         If Application.Current Is Nothing Then Exit Sub
@@ -62,34 +56,16 @@ Public Class cls_toaster_win10
                                       lv_timer.Stop()
                                       lv_toast.Close()
                                   End Sub
-        ' Ein Klick schließt den Hinweis sofort.
-        AddHandler lv_toast.MouseLeftButtonUp, Sub() lv_toast.Close()
-        AddHandler lv_toast.Closed, Sub()
-                                        lv_timer.Stop()
-                                        open_toasts.Remove(lv_toast)
-                                        arrange_toasts()
-                                    End Sub
-        ' Die Größe steht erst nach dem Anzeigen fest, erst dann wird der Platz bestimmt.
-        AddHandler lv_toast.ContentRendered, Sub() arrange_toasts()
+        ' Die Größe steht erst nach dem Anzeigen fest, erst dann wird der Platz unten rechts bestimmt.
+        AddHandler lv_toast.ContentRendered, Sub()
+                                                 lv_toast.Left = SystemParameters.WorkArea.Right - lv_toast.ActualWidth - 8
+                                                 lv_toast.Top = SystemParameters.WorkArea.Bottom - lv_toast.ActualHeight - 8
+                                             End Sub
 
-        open_toasts.Add(lv_toast)
         lv_toast.Show()
         lv_timer.Start()
 
         If v_sound Then System.Media.SystemSounds.Asterisk.Play()
-    End Sub
-
-    ''' <summary>
-    ''' Setzt die offenen Hinweise von unten rechts nach oben übereinander.
-    ''' </summary>
-    Private Shared Sub arrange_toasts()
-        Const lv_gap As Double = 8
-        Dim lv_bottom = SystemParameters.WorkArea.Bottom - lv_gap
-        For Each lv_toast In open_toasts
-            lv_toast.Left = SystemParameters.WorkArea.Right - lv_toast.ActualWidth - lv_gap
-            lv_toast.Top = lv_bottom - lv_toast.ActualHeight
-            lv_bottom = lv_toast.Top - lv_gap
-        Next
     End Sub
 
     ''' <summary>

@@ -16,20 +16,6 @@ Namespace HHHB3.ViewModel
         Private __bookjournals As New ObservableCollection(Of bookjournal_v01)
 
         ''' <summary>
-        ''' Die Buchungsjournale (eins je Konto), z.B. für eine Auswahl; bezeichnung ist der Kontoname mit " - Journal".
-        ''' </summary>
-        Private _BookJournals As ListCollectionView
-        Public Property BookJournals As ListCollectionView
-            Get
-                Return _BookJournals
-            End Get
-            Set(value As ListCollectionView)
-                _BookJournals = value
-                RaisePropertyChanged("BookJournals")
-            End Set
-        End Property
-
-        ''' <summary>
         ''' Die gespeicherten Importdefinitionen (Spaltenzuordnungen) für cmdImportDefinitionLoad.
         ''' </summary>
         Private _ImportDefinitions As ListCollectionView
@@ -53,7 +39,6 @@ Namespace HHHB3.ViewModel
             dbo.Set(Of bookjournal_entry_v01)().Load()
             __bookjournals = dbo.m_bookjournal_v01.Local
             __bookjournalentries = dbo.Set(Of bookjournal_entry_v01)().Local
-            BookJournals = New ListCollectionView(__bookjournals)
 
             dbo.m_bookjournal_import_definition_v01.Load()
             dbo.Set(Of bookjournal_import_definition_entry_v01)().Load()
