@@ -1,7 +1,7 @@
 ' Stand-in for EntityFramework.SqlServerCompact's SqlCeProviderServices (the EF6 provider of SQL Server Compact 4.0).
 ' The database file ("Data Source=<file>.hhdb3") is a SQLite file: queries and commands are made by SQLite's own
 ' EF6 provider; this class adds what that provider lacks here (its manifest, creating/finding/deleting the file
-' with all tables, and the SQL functions last_rows_affected() and CHARINDEX).
+' with all tables, and the SQL function last_rows_affected()).
 Imports System.Data.Common
 Imports System.Data.Entity.Core.Common
 Imports System.Data.Entity.Core.Common.CommandTrees
@@ -24,10 +24,6 @@ Namespace System.Data.Entity.SqlServerCompact
         Private Shared ReadOnly v_manifest As DbProviderManifest = create_manifest()
 
         Public Shared ReadOnly Instance As New SqlCeProviderServices()
-
-        Shared Sub New()
-            SQLiteFunction.RegisterFunction(GetType(CharIndexFunction))
-        End Sub
 
         ''' <summary>
         ''' SQLite's manifest reads its options from the token with a method System.Data.SQLite 2 no longer has;
@@ -136,23 +132,6 @@ Namespace System.Data.Entity.SqlServerCompact
             Return """" & name.Replace("""", """""") & """"
         End Function
 
-    End Class
-
-    ''' <summary>
-    ''' CHARINDEX(search, text[, start]) as SQL Server Compact has it (SQLite's EF6 provider writes it for IndexOf):
-    ''' 1-based position of search in text from start on, case ignored, 0 when it is not there.
-    ''' </summary>
-    <SQLiteFunction(Name:="CHARINDEX", Arguments:=-1, FuncType:=FunctionType.Scalar)>
-    Public Class CharIndexFunction
-        Inherits SQLiteFunction
-
-        Public Overrides Function Invoke(args() As Object) As Object
-            If args.Length < 2 OrElse Convert.IsDBNull(args(0)) OrElse Convert.IsDBNull(args(1)) Then Return DBNull.Value
-            Dim text As String = Convert.ToString(args(1))
-            Dim start As Integer = If(args.Length > 2, Math.Max(1, Convert.ToInt32(args(2))), 1)
-            If start > text.Length + 1 Then Return 0L
-            Return CLng(text.IndexOf(Convert.ToString(args(0)), start - 1, StringComparison.OrdinalIgnoreCase) + 1)
-        End Function
     End Class
 
 End Namespace

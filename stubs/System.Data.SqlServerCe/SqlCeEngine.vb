@@ -30,9 +30,8 @@ Namespace System.Data.SqlServerCe
         End Function
 
         ''' <summary>
-        ''' Rebuilds every index and then the file. With a connection string the repaired copy is written to that
-        ''' file and the source stays as it is; with Nothing the source file is repaired in place. RecoverAllOrFail
-        ''' throws when the result still fails the integrity check.
+        ''' Rebuilds every index and then the file, in place (the program passes Nothing as connection string).
+        ''' RecoverAllOrFail throws when the result still fails the integrity check.
         ''' </summary>
         Public Sub Repair(connectionString As String, options As RepairOption)
             Using con As New SQLiteConnection(LocalConnectionString)
@@ -40,22 +39,11 @@ Namespace System.Data.SqlServerCe
                 Using cmd As New SQLiteCommand("REINDEX", con)
                     cmd.ExecuteNonQuery()
                 End Using
-                If String.IsNullOrEmpty(connectionString) Then
-                    Using cmd As New SQLiteCommand("VACUUM", con)
-                        cmd.ExecuteNonQuery()
-                    End Using
-                    If options = RepairOption.RecoverAllOrFail AndAlso Not IntegrityOk(con) Then
-                        Throw New InvalidOperationException("Die Datenbank konnte nicht ohne Datenverlust repariert werden.")
-                    End If
-                Else
-                    Dim target As String = New SQLiteConnectionStringBuilder(connectionString).DataSource
-                    Using cmd As New SQLiteCommand("VACUUM INTO @target", con)
-                        cmd.Parameters.AddWithValue("@target", target)
-                        cmd.ExecuteNonQuery()
-                    End Using
-                    If options = RepairOption.RecoverAllOrFail AndAlso Not New SqlCeEngine(connectionString).Verify() Then
-                        Throw New InvalidOperationException("Die Datenbank konnte nicht ohne Datenverlust repariert werden.")
-                    End If
+                Using cmd As New SQLiteCommand("VACUUM", con)
+                    cmd.ExecuteNonQuery()
+                End Using
+                If options = RepairOption.RecoverAllOrFail AndAlso Not IntegrityOk(con) Then
+                    Throw New InvalidOperationException("Die Datenbank konnte nicht ohne Datenverlust repariert werden.")
                 End If
             End Using
         End Sub

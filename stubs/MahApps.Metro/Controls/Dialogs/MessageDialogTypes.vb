@@ -6,7 +6,6 @@ Namespace MahApps.Metro.Controls.Dialogs
         Affirmative = 0
         AffirmativeAndNegative = 1
         AffirmativeAndNegativeAndSingleAuxiliary = 2
-        AffirmativeAndNegativeAndDoubleAuxiliary = 3
     End Enum
 
     ''' <summary>The button the user pressed.</summary>
@@ -15,7 +14,6 @@ Namespace MahApps.Metro.Controls.Dialogs
         Negative = 0
         Affirmative = 1
         FirstAuxiliary = 2
-        SecondAuxiliary = 3
     End Enum
 
     ''' <summary>The button texts of a dialog.</summary>
@@ -24,7 +22,6 @@ Namespace MahApps.Metro.Controls.Dialogs
         Public Property AffirmativeButtonText As String = "OK"
         Public Property NegativeButtonText As String = "Cancel"
         Public Property FirstAuxiliaryButtonText As String = "Cancel"
-        Public Property SecondAuxiliaryButtonText As String = "Cancel"
 
     End Class
 

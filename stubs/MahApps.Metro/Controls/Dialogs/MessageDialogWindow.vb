@@ -23,8 +23,7 @@ Namespace MahApps.Metro.Controls.Dialogs
             Dim buttons As New StackPanel With {.Orientation = Orientation.Horizontal, .HorizontalAlignment = HorizontalAlignment.Right, .Margin = New Thickness(10, 0, 10, 10)}
             AddButton(buttons, settings.AffirmativeButtonText, MessageDialogResult.Affirmative).IsDefault = True
             If style <> MessageDialogStyle.Affirmative Then AddButton(buttons, settings.NegativeButtonText, MessageDialogResult.Negative)
-            If style >= MessageDialogStyle.AffirmativeAndNegativeAndSingleAuxiliary Then AddButton(buttons, settings.FirstAuxiliaryButtonText, MessageDialogResult.FirstAuxiliary)
-            If style = MessageDialogStyle.AffirmativeAndNegativeAndDoubleAuxiliary Then AddButton(buttons, settings.SecondAuxiliaryButtonText, MessageDialogResult.SecondAuxiliary)
+            If style = MessageDialogStyle.AffirmativeAndNegativeAndSingleAuxiliary Then AddButton(buttons, settings.FirstAuxiliaryButtonText, MessageDialogResult.FirstAuxiliary)
 
             Dim text As New TextBlock With {.Text = message, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(15)}
             Dim panel As New DockPanel

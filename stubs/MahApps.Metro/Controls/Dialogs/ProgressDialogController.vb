@@ -12,9 +12,6 @@ Namespace MahApps.Metro.Controls.Dialogs
         ''' <summary>Raised when the user presses the cancel button (or closes the window of a cancelable dialog). The dialog stays open.</summary>
         Public Event Canceled(sender As Object, e As EventArgs)
 
-        ''' <summary>True once the user has asked to cancel.</summary>
-        Public ReadOnly Property IsCanceled As Boolean
-
         ''' <summary>Builds and shows the dialog, owned by owner (may be Nothing). The owner cannot be used while it is open.</summary>
         Friend Sub New(owner As Window, title As String, message As String, isCancelable As Boolean, settings As MetroDialogSettings)
             If settings Is Nothing Then settings = New MetroDialogSettings()
@@ -51,16 +48,11 @@ Namespace MahApps.Metro.Controls.Dialogs
         End Sub
 
         Private Sub Cancel()
-            _IsCanceled = True
             RaiseEvent Canceled(Me, EventArgs.Empty)
         End Sub
 
         Public Sub SetMessage(message As String)
             _window.Dispatcher.Invoke(Sub() _message.Text = message)
-        End Sub
-
-        Public Sub SetTitle(title As String)
-            _window.Dispatcher.Invoke(Sub() _window.Title = title)
         End Sub
 
         ''' <summary>Shows the bar at value (between Minimum and Maximum).</summary>
@@ -92,12 +84,6 @@ Namespace MahApps.Metro.Controls.Dialogs
             Set(value As Double)
                 _window.Dispatcher.Invoke(Sub() _bar.Maximum = value)
             End Set
-        End Property
-
-        Public ReadOnly Property IsOpen As Boolean
-            Get
-                Return _window.Dispatcher.Invoke(Function() _window.IsVisible)
-            End Get
         End Property
 
         ''' <summary>Closes the dialog and gives the owner back; a second call does nothing.</summary>
