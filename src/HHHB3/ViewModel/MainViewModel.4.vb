@@ -33,7 +33,7 @@ Namespace HHHB3.ViewModel
                                      .Fill = If(v_rep.positive = True, SettingsCurrent.color_pos_value_brush, SettingsCurrent.color_neg_value_brush)}
                 Dim __values As New ChartValues(Of Double)
                 ' The ids are separated by semicolons. Ids that match no category are skipped, and
-                ' rows keep the order of the list. For example, "a;b;c" gives at most three rows,
+                ' rows keep the order of the list. For example, "3;7;12" gives at most three rows,
                 ' in that order.
                 Dim arr_cat = v_rep.selected_category_ids.Split({";"}, StringSplitOptions.None)
                 For i = 0 To arr_cat.Count - 1
