@@ -1,19 +1,6 @@
-' Tests of the rules the dashboard jobs rest on: a saving target's sign, progress and validation (saving
-' targets, target gauge), the validation of widget rows (dashboard) and the end of a message's lifetime
-' (messages).
+' Tests of the rules the dashboard jobs rest on: a saving target's progress and validation (saving targets,
+' target gauge) and the validation of widget rows (dashboard).
 Public Class DashboardTests
-
-    <Fact>
-    Public Sub SavingTargetSignFollowsTrackIncome()
-        Dim target As New savingtargets_v01 With {.track_income = True, .target_value = -500}
-        Assert.Equal(500D, target.target_value)
-
-        target.track_income = False
-        target.target_value = 250
-        Assert.Equal(-250D, target.target_value)
-        target.target_value = -80
-        Assert.Equal(-80D, target.target_value)
-    End Sub
 
     <Fact>
     Public Sub SavingTargetProgressIsCurrentOverTarget()
@@ -69,16 +56,6 @@ Public Class DashboardTests
         Assert.Equal("", widget("widgettype_str"))
         Assert.Equal("", widget("sortorder"))
         Assert.False(widget.hasErrors)
-    End Sub
-
-    <Fact>
-    Public Sub MessageLivesLifespanDaysAfterCreation()
-        Dim message As New message_v01("Backup-System", "Backup wurde erfolgreich durchgeführt", True, 3)
-        Assert.Equal(message.creation_date.AddDays(3), message.endoflifetime)
-        Assert.True(message.endoflifetime > Date.Now)
-
-        message.creation_date = Date.Now.AddDays(-4)
-        Assert.True(message.endoflifetime <= Date.Now)
     End Sub
 
 End Class

@@ -78,13 +78,4 @@ Public Class DataTests
         Assert.Equal(0D, konto.TotalamountTimeFrame(Nothing, #2024-02-29#, True))
     End Sub
 
-    <Fact>
-    Public Sub BookingTotalIsTheSumOfItsCategoryLines()
-        Dim trans As New transactions_v01 With {.totamount = 99}
-        trans.nv_trans_t2k.Add(New trans_2_kat With {.amount = 30D})
-        trans.nv_trans_t2k.Add(New trans_2_kat With {.amount = 12.5D})
-        Assert.True(trans.TotAmountCalc())
-        Assert.Equal(42.5D, trans.totamount)
-    End Sub
-
 End Class

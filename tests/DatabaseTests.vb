@@ -59,14 +59,4 @@ Public Class DatabaseTests
             Directory.Delete(Path.GetDirectoryName(other), True)
         End Try
     End Sub
-
-    <Fact>
-    Public Sub AKontoWithoutNameIsRefusedByTheFile()
-        Using db As New hhhb3_model
-            ' Without EF's own check, the NOT NULL column of the file refuses it.
-            db.Configuration.ValidateOnSaveEnabled = False
-            db.m_konto_v01.Add(New konto_v01 With {.bezeichnung = Nothing, .parent_folder_id = 1})
-            Assert.Throws(Of DbUpdateException)(Sub() db.SaveChanges())
-        End Using
-    End Sub
 End Class

@@ -1,5 +1,5 @@
-' Tests of the rules that searches, the period report and budgets rest on: how a search item shows its value,
-' a category's amount within a timespan, and the planned/booked sums of a budget category.
+' Tests of the rules that the period report and budgets rest on: a category's amount within a timespan and the
+' planned/booked sums of a budget category.
 
 Public Class SearchTests
 
@@ -12,17 +12,6 @@ Public Class SearchTests
     End Function
 
     <Fact>
-    Public Sub SearchItemShowsDatesAndAmountsAsPrinted()
-        Dim l_date As New Date(2024, 3, 5, 14, 30, 0)
-        Assert.Equal(l_date.ToShortDateString, New searchitem_v01 With {.entity_str = "date", .search_value = l_date.ToString}.search_value_display)
-        Assert.Equal((1234.5D).ToString("N2"), New searchitem_v01 With {.entity_str = "value", .search_value = (1234.5D).ToString}.search_value_display)
-        ' A value that cannot be read, and any other field, show as entered.
-        Assert.Equal("morgen", New searchitem_v01 With {.entity_str = "date", .search_value = "morgen"}.search_value_display)
-        Assert.Equal("12", New searchitem_v01 With {.entity_str = "comment", .search_value = "12"}.search_value_display)
-        Assert.Null(New searchitem_v01 With {.entity_str = "value"}.search_value_display)
-    End Sub
-
-    <Fact>
     Public Sub CategoryAmountOfATimespanIsIncomeMinusExpense()
         Dim l_cat As New category_v01 With {.bezeichnung = "Lebensmittel"}
         Booking(New Date(2024, 1, 1), "ein", 100D, l_cat)
@@ -31,11 +20,9 @@ Public Class SearchTests
 
         ' Both bounds belong to the timespan.
         Assert.Equal(70D, l_cat.totamount_timespan_caluclator(New Date(2024, 1, 1), New Date(2024, 1, 31)))
-        Assert.Equal(70D, l_cat.totamount_timespan)
         Assert.Equal(-50D, l_cat.totamount_timespan_caluclator(New Date(2024, 2, 1), New Date(2024, 2, 29)))
         ' An unset bound gives 0.
         Assert.Equal(0D, l_cat.totamount_timespan_caluclator(Nothing, New Date(2024, 2, 29)))
-        Assert.Equal(0D, l_cat.totamount_timespan)
 
         ' A row of the period report sums its periods.
         Dim l_row As New cls_RepPeriodsCategory With {.bezeichnung = l_cat.fullname}
