@@ -16,7 +16,17 @@ Public Class searchitem_v01
 
     Public Property sortorder As Integer
     Public Property left_parenthesis As String = ""
-    Public Property entity_str As String = "date"
+    Public Property entity_str As String
+        Get
+            Return v_entity_str
+        End Get
+        Set(value As String)
+            v_entity_str = value
+            ' The view picks the comparers offered from the field (search_templateselector_comparer).
+            NotifyPropertyChanged("entity_str")
+        End Set
+    End Property
+    Private v_entity_str As String = "date"
     Public Property comparer As String = "="
     Public Property search_value As String
     Public Property right_parenthesis As String = ""

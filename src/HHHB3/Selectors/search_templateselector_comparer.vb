@@ -32,6 +32,18 @@ Public Class search_templateselector_comparer
      Public Overrides Function SelectTemplate(ByVal item As Object, ByVal container As DependencyObject) As DataTemplate
             Dim searchitem1 = TryCast(item, searchitem_v01)
             If searchitem1 IsNot Nothing
+                ' A cell keeps the template chosen here, so a change of the field has it chosen anew.
+                Dim presenter = TryCast(container, ContentPresenter)
+                If presenter IsNot Nothing Then
+                    Dim handler As ComponentModel.PropertyChangedEventHandler = Nothing
+                    handler = Sub(s, e)
+                                  If e.PropertyName <> "entity_str" Then Exit Sub
+                                  RemoveHandler searchitem1.PropertyChanged, handler
+                                  presenter.ContentTemplateSelector = Nothing
+                                  presenter.ContentTemplateSelector = Me
+                              End Sub
+                    AddHandler searchitem1.PropertyChanged, handler
+                End If
                 Select Case searchitem1.entity_str
                 Case "date"
                     Return ComparerStrDate
