@@ -32,12 +32,14 @@ Namespace HHHB3.ViewModel
                 ' needed because a missing report also reaches this dialog.
                 If Not r = MahApps.Metro.Controls.Dialogs.MessageDialogResult.Affirmative AndAlso v_rep IsNot Nothing Then
                     v_rep.CancelEdit()
+                    v_rep.BeginEdit()
                 End If
             Else
                 ' EndEdit commits the pending edits to the entity before SaveChanges writes them
-                ' to the database.
+                ' to the database; the open report stays in edit, so later edits can be saved too.
                 v_rep.EndEdit()
                 dbo.SaveChanges()
+                v_rep.BeginEdit()
 
             End If
         End Sub

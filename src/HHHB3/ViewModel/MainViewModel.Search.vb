@@ -561,7 +561,7 @@ Namespace HHHB3.ViewModel
         End Function
 
         ''' <summary>
-        ''' A report page is in edit from opening (MenuAdd) until it is saved.
+        ''' A report page is in edit from opening (MenuAdd) on; saving begins a new edit.
         ''' </summary>
         Private Function ReportSaveCanExecute(v_rep As report_base_v01) As Boolean
             Return v_rep IsNot Nothing AndAlso v_rep.isinEdit
