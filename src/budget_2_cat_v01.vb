@@ -220,4 +220,22 @@ Public Class budget_2_cat_v01
         NotifyPropertyChanged("sum_ist")
         NotifyPropertyChanged("sum_delta")
     End Sub
+
+    ''' <summary>
+    ''' The planned amounts of the periods belong to the line's edit: CancelEdit puts them back as
+    ''' BeginEdit found them (the base restores only the line's own values).
+    ''' </summary>
+    Private v_should_amounts As Dictionary(Of budget2cat_2_value_v01, Decimal)
+    Public Overrides Sub BeginEdit()
+        MyBase.BeginEdit()
+        v_should_amounts = nv_budget2cat_2_value.ToDictionary(Function(x) x, Function(x) x.should_amount)
+    End Sub
+    Public Overrides Sub CancelEdit()
+        If isinEdit Then
+            For Each v_value In v_should_amounts
+                v_value.Key.should_amount = v_value.Value
+            Next
+        End If
+        MyBase.CancelEdit()
+    End Sub
 End Class

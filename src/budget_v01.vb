@@ -463,6 +463,7 @@ Partial Public Class budget_v01
 
         NotifyPropertyChanged("sum_should")
         NotifyPropertyChanged("sum_is")
+        NotifyPropertyChanged("sum_delta")
 
         NotifyPropertyChanged("sum_should_income")
         NotifyPropertyChanged("sum_is_income")

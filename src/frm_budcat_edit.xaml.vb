@@ -12,4 +12,13 @@ Public Class frm_budcat_edit
         Me.DialogResult = True
     End Sub
 
+    ''' <summary>
+    ''' The booked amounts (Ist) of the periods follow the category chosen.
+    ''' </summary>
+    Private Sub cmb_category_SelectionChanged(sender As Object, e As Controls.SelectionChangedEventArgs)
+        For Each v_value In DirectCast(DataContext, budget_2_cat_v01).nv_budget2cat_2_value
+            v_value.NotifyPropertyChanged("is_amount")
+        Next
+    End Sub
+
 End Class

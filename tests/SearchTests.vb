@@ -1,5 +1,5 @@
 ' Tests of the rules that searches, the period report and budgets rest on: how a search item shows its value,
-' a category's amount within a timespan, and the planned/booked sums of a budget category.
+' a category's amount within a timespan, the planned/booked sums of a budget category and the cancel of its editor.
 
 Public Class SearchTests
 
@@ -69,6 +69,31 @@ Public Class SearchTests
         Assert.Equal(80D, l_b2c.sum_delta)
         l_b2c.income = True
         Assert.Equal(-80D, l_b2c.sum_delta)
+    End Sub
+
+    <Fact>
+    Public Sub CancelledBudgetLineEditRestoresThePlannedAmountsOfItsPeriods()
+        Dim l_b2c As New budget_2_cat_v01 With {.should_amount_internal = 100D}
+        Dim l_jan As New budget2cat_2_value_v01 With {.should_amount = 100D, .nv_budget_2_cat_back = l_b2c}
+        l_b2c.nv_budget2cat_2_value.Add(l_jan)
+
+        ' The line editor (frm_budcat_edit) edits the line; its grid edits and commits each period row.
+        l_b2c.BeginEdit()
+        l_b2c.should_amount_internal = 250D
+        l_jan.BeginEdit()
+        l_jan.should_amount = 250D
+        l_jan.EndEdit()
+        l_b2c.CancelEdit()
+        Assert.Equal(100D, l_b2c.should_amount_internal)
+        Assert.Equal(100D, l_jan.should_amount)
+        Assert.Equal(100D, l_b2c.sum_soll)
+
+        ' A confirmed edit stays.
+        l_b2c.BeginEdit()
+        l_jan.should_amount = 250D
+        l_b2c.EndEdit()
+        l_b2c.CancelEdit()
+        Assert.Equal(250D, l_jan.should_amount)
     End Sub
 
 End Class

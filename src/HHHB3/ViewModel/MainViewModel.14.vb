@@ -17,9 +17,9 @@ Partial Public Class MainViewModel
 
     ''' <summary>
     ''' As an Async Sub, this returns to the caller at the first Await, and the caller cannot wait
-    ''' for it.
+    ''' for it. When a line is added, v_categories are the categories the user may pick for it.
     ''' </summary>
-    Private Async Sub BudgetBudCatEdit(v_b2c As budget_2_cat_v01)
+    Private Async Sub BudgetBudCatEdit(v_b2c As budget_2_cat_v01, Optional v_categories As List(Of category_v01) = Nothing)
         If IsNothing(v_b2c) = False Then
 
 
@@ -113,6 +113,10 @@ Partial Public Class MainViewModel
                 .ShowActivated = True,
                 .DataContext = v_b2c
             }
+            If v_categories IsNot Nothing Then
+                dialog.cmb_category.ItemsSource = v_categories
+                dialog.cmb_category.Visibility = Visibility.Visible
+            End If
 
             dialog.ShowDialog()
             ' DialogResult is a nullable Boolean; closing the window without setting it gives
@@ -124,6 +128,9 @@ Partial Public Class MainViewModel
             Else
                 v_b2c.CancelEdit()
             End If
+            ' The line's sums and the budget's totals follow its values.
+            v_b2c.notify_all()
+            v_b2c.nv_budget_2_budcat_back.notify_changes()
 
         End If
 
@@ -145,6 +152,7 @@ Partial Public Class MainViewModel
             ' The values are deleted and saved first, so the category row is deleted only after
             ' its value rows are gone.
             If result = MessageDialogResult.Affirmative Then
+                Dim v_budget = v_b2c.nv_budget_2_budcat_back
                 ' Soll-Werte löschen:
                 If v_b2c.nv_budget2cat_2_value IsNot Nothing Then
                     If v_b2c.nv_budget2cat_2_value.Count > 0 Then
@@ -158,6 +166,7 @@ Partial Public Class MainViewModel
                 ' Jetzt die Kategorie löschen:
                 dbo.Entry(v_b2c).State = EntityState.Deleted
                 dbo.SaveChanges()
+                v_budget?.notify_changes()
             End If
         End If
 

@@ -771,10 +771,11 @@ Namespace HHHB3.ViewModel
 
         ''' <summary>
         ''' Links the first free category as income or expense and opens it in the category editor
-        ''' (BudgetBudCatEdit), which builds its period values.
+        ''' (BudgetBudCatEdit), which builds its period values; there the user picks one of the free categories.
         ''' </summary>
         Private Sub BudgetKatAdd(v_budget As budget_v01, v_income As Boolean)
-            Dim l_cat = BudgetFreeCategories(v_budget).FirstOrDefault
+            Dim l_free = BudgetFreeCategories(v_budget).ToList
+            Dim l_cat = l_free.FirstOrDefault
             If l_cat Is Nothing Then Exit Sub
             Dim l_b2c As New budget_2_cat_v01 With {.income = v_income,
                                                     .category_id = l_cat.cat_id,
@@ -783,7 +784,7 @@ Namespace HHHB3.ViewModel
             v_budget.nv_budget_2_budcat.Add(l_b2c)
             dbo.SaveChanges()
             v_budget.notify_changes()
-            BudgetBudCatEdit(l_b2c)
+            BudgetBudCatEdit(l_b2c, l_free)
         End Sub
 
         ''' <summary>
