@@ -90,6 +90,7 @@ Namespace HHHB3.ViewModel
                     ' Each copy is saved before the next one is loaded.
                     Me.dbo.SaveChanges()
                     Me.dbo.ChangeTracker.DetectChanges()
+                    SavingTargetRecalculate(itmcopy)
                 Next
                 Me.SavingTargets.MoveCurrentToLast()
             End If

@@ -482,29 +482,34 @@ Namespace HHHB3.ViewModel
         End Sub
 
         ''' <summary>
-        ''' Speichert die in der Liste geänderten Angaben des aktuellen Ziels, wenn sie gültig sind,
-        ''' und rechnet es neu. Ungültige Angaben werden gemeldet.
+        ''' Speichert die in der Liste geänderten Angaben aller geänderten und neuen Ziele, wenn sie
+        ''' gültig sind, und rechnet sie neu. Ungültige Angaben werden gemeldet.
         ''' </summary>
         Private Async Sub SavingTargetEdit()
-            Dim lv_target = TryCast(SavingTargets.CurrentItem, savingtargets_v01)
-            If lv_target Is Nothing Then Exit Sub
             If SavingTargets.IsEditingItem Then SavingTargets.CommitEdit()
+            dbo.ChangeTracker.DetectChanges()
+            Dim lv_targets = dbo.ChangeTracker.Entries(Of savingtargets_v01).Where(Function(x) x.State = EntityState.Added OrElse x.State = EntityState.Modified).Select(Function(x) x.Entity).ToList
 
-            Dim lv_errors = SavingTargetErrors(lv_target)
-            If lv_errors.Count > 0 Then
-                Dim sb As New StringBuilder
+            Dim sb As New StringBuilder
+            For Each lv_target In lv_targets
+                Dim lv_errors = SavingTargetErrors(lv_target)
+                If lv_errors.Count = 0 Then Continue For
                 sb.AppendLine("Das Ziel " & lv_target.bezeichnung & " kann nicht gespeichert werden:")
                 For Each lv_error In lv_errors
                     sb.AppendLine(lv_error.ErrorMessage)
                 Next
+            Next
+            If sb.Length > 0 Then
                 Await DialogManager.ShowMessageAsync(Application.Current.MainWindow, "Spar-/Ausgabenziel bearbeiten", sb.ToString)
                 Exit Sub
             End If
 
-            If lv_target.isinEdit Then lv_target.EndEdit()
-            lv_target.nv_target_2_konto = __konten.FirstOrDefault(Function(x) x.kto_id = lv_target.kto_id)
+            For Each lv_target In lv_targets
+                If lv_target.isinEdit Then lv_target.EndEdit()
+                lv_target.nv_target_2_konto = __konten.FirstOrDefault(Function(x) x.kto_id = lv_target.kto_id)
+            Next
             dbo.SaveChanges()
-            SavingTargetRecalculate(lv_target)
+            lv_targets.ForEach(AddressOf SavingTargetRecalculate)
         End Sub
 
         ''' <summary>
