@@ -1,5 +1,6 @@
 ' Stand-in for LiveCharts.Wpf.CartesianChart (LiveCharts.Wpf 0.9): draws each series' values as bars,
 ' grouped by position, with the labels and titles of the first X and Y axis.
+Imports System.Collections.Specialized
 Imports System.Globalization
 Imports System.Windows
 Imports System.Windows.Media
@@ -12,10 +13,36 @@ Namespace Global.LiveCharts.Wpf
         Private Const YSteps As Integer = 5
 
         ''' <summary>The X axes; the first one gives the title and the labels of the positions.</summary>
-        Public Property AxisX As New AxesCollection
+        Public ReadOnly Property AxisX As New AxesCollection
 
         ''' <summary>The Y axes; the first one gives the title and the formatter of the values.</summary>
-        Public Property AxisY As New AxesCollection
+        Public ReadOnly Property AxisY As New AxesCollection
+
+        Public Sub New()
+            AddHandler AxisX.CollectionChanged, AddressOf AxesChanged
+            AddHandler AxisY.CollectionChanged, AddressOf AxesChanged
+        End Sub
+
+        ''' <summary>The axes are logical children of the chart: they take its DataContext, so their bindings (Labels) resolve.</summary>
+        Private Sub AxesChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
+            If e.OldItems IsNot Nothing Then
+                For Each a As Axis In e.OldItems
+                    RemoveLogicalChild(a)
+                Next
+            End If
+            If e.NewItems IsNot Nothing Then
+                For Each a As Axis In e.NewItems
+                    AddLogicalChild(a)
+                Next
+            End If
+            InvalidateVisual()
+        End Sub
+
+        Protected Overrides ReadOnly Property LogicalChildren As IEnumerator
+            Get
+                Return AxisX.Concat(AxisY).GetEnumerator()
+            End Get
+        End Property
 
         Protected Overrides Sub DrawPlot(dc As DrawingContext, area As Rect, series As List(Of LiveCharts.Definitions.Series.ISeriesView))
             Dim xAxis = If(AxisX IsNot Nothing, AxisX.FirstOrDefault(), Nothing)

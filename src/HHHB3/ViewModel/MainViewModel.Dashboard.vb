@@ -192,13 +192,14 @@ Namespace HHHB3.ViewModel
         End Function
 
         ''' <summary>
-        ''' Übernimmt Säulen und Beschriftungen eines berechneten Berichts in eine Kachel. Die
-        ''' Beschriftungen sind eine neue Liste, damit die Bindung sie neu liest.
+        ''' Übernimmt Säulen (v_pie: die Kreisstücke, eins je Eintrag) und Beschriftungen eines
+        ''' berechneten Berichts in eine Kachel. Die Beschriftungen sind eine neue Liste, damit die
+        ''' Bindung sie neu liest.
         ''' </summary>
-        Private Sub DashboardChartFill(v_tile As cls_dashboard_base, v_rep As report_base_v01, v_series As SeriesCollection, v_labelsproperty As String)
+        Private Sub DashboardChartFill(v_tile As cls_dashboard_base, v_rep As report_base_v01, v_series As SeriesCollection, v_labelsproperty As String, Optional v_pie As Boolean = False)
             v_series.Clear()
             If v_rep IsNot Nothing Then
-                For Each lv_series In v_rep.Chart_Series.ToList
+                For Each lv_series In If(v_pie, v_rep.PieChart_Series, v_rep.Chart_Series).ToList
                     v_series.Add(lv_series)
                 Next
             End If
@@ -247,7 +248,7 @@ Namespace HHHB3.ViewModel
                 lv_rep = DashboardWidgetReport(p, "rep_receiver", True)
                 RepReceiverDo(lv_rep)
             End If
-            DashboardChartFill(p, lv_rep, p.Chart_Recs_Series, "Chart_Recs_Labels")
+            DashboardChartFill(p, lv_rep, p.Chart_Recs_Series, "Chart_Recs_Labels", True)
         End Sub
 
         Private Sub Chart_TopReceivers_Updater(p As cls_home_topreceivers)
@@ -264,7 +265,7 @@ Namespace HHHB3.ViewModel
                 lv_rep = DashboardWidgetReport(p, "rep_person", True)
                 RepPersonDo(lv_rep)
             End If
-            DashboardChartFill(p, lv_rep, p.Chart_Pers_Series, "Chart_Pers_Labels")
+            DashboardChartFill(p, lv_rep, p.Chart_Pers_Series, "Chart_Pers_Labels", True)
         End Sub
 
         Private Sub Chart_TopPersons_Updater(p As cls_home_toppersons)
