@@ -281,7 +281,7 @@ Namespace HHHB3.ViewModel
 
         ''' <summary>
         ''' Legt eine Wiederholungsbuchung an. v_obj(0) ist der interne Typname, v_obj(1) optional
-        ''' das Konto. Die erste Fälligkeit ist das Startdatum.
+        ''' das Konto. Die erste Fälligkeit ist das im Dialog gewählte Datum.
         ''' </summary>
         Private Async Sub TransactionRepeatAdd(p As Object())
             Dim lv_frm As New frm_transactionrepeat_addedit
@@ -325,8 +325,6 @@ Namespace HHHB3.ViewModel
                     End If
 
                     If transactionrepeat_consistency_checker(lv_transrep) AndAlso TransactionRepeatConsistencyCheck(lv_transrep) Then
-                        ' The series is first due on its start date.
-                        lv_transrep.faelligkeit = lv_transrep.datum
                         Transactions_Repeat.AddNewItem(lv_transrep)
                         Transactions_Repeat.CommitNew()
                         dbo.SaveChanges()

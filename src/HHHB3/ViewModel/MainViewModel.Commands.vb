@@ -218,7 +218,7 @@ Partial Public Class MainViewModel
         Dim fd As New System.Windows.Forms.SaveFileDialog
 
         With fd
-            If v_filename IsNot "" Then
+            If v_filename <> "" Then
                 .FileName = v_filename & ".hhdb3"
             End If
 
