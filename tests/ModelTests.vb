@@ -1,5 +1,5 @@
 ' Tests of the rules that editing and the collection views rest on: model_base's validation and edit
-' snapshot, and the filter predicates of all_filters.
+' snapshot, the settings page's shown values and its closing, and the filter predicates of all_filters.
 Imports HHHB3.HHHB3.Filters
 
 Public Class ModelTests
@@ -33,6 +33,42 @@ Public Class ModelTests
         folder.EndEdit()
         folder.CancelEdit()
         Assert.Equal("Urlaub", folder.bezeichnung)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsShowEachChangeAndTheDiscardedValues()
+        Dim setting As New settings With {.doc_path = "/daten/belege"}
+        setting.BeginEdit()
+        Dim changed As New List(Of String)
+        AddHandler setting.PropertyChanged, Sub(s, e) changed.Add(e.PropertyName)
+
+        ' A folder chosen with "..." and a colour typed in are shown at once, the colour's preview too.
+        setting.doc_path = "/daten/neu"
+        setting.color_pos_value = "Blue"
+        Assert.Equal({"doc_path", "color_pos_value", "color_pos_value_brush"}, changed)
+
+        ' "Verwerfen" shows the values from before the edit again.
+        changed.Clear()
+        setting.CancelEdit()
+        Assert.Equal("/daten/belege", setting.doc_path)
+        Assert.Equal("Green", setting.color_pos_value)
+        Assert.Contains("doc_path", changed)
+        Assert.Contains("color_pos_value_brush", changed)
+        Assert.DoesNotContain(Nothing, changed)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheSettingsPageDiscardsItsEdits()
+        Dim setting As New settings With {.backup_count = 5}
+        setting.BeginEdit()
+        setting.backup_count = 9
+        Dim changed As New List(Of String)
+        AddHandler setting.PropertyChanged, Sub(s, e) changed.Add(e.PropertyName)
+
+        setting.cmdClose.Execute(Nothing)
+        Assert.Equal(5, setting.backup_count)
+        Assert.False(setting.isinEdit)
+        Assert.Equal("IsClosed", changed.Last())
     End Sub
 
     <Fact>

@@ -475,8 +475,6 @@ Namespace HHHB3.ViewModel
         Private Sub CancelSettings()
             If SettingsCurrent Is Nothing Then Exit Sub
             SettingsCurrent.CancelEdit()
-            ' settings raises no change of its single values, so bindings read them anew through SettingsCurrent.
-            RaisePropertyChanged("SettingsCurrent")
             If MenuCollection IsNot Nothing AndAlso MenuCollection.Contains(SettingsCurrent) Then
                 SettingsCurrent.BeginEdit()
             End If
