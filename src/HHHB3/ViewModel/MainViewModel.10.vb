@@ -1304,6 +1304,8 @@ Partial Public Class MainViewModel
 
         TrySplashMessage("Konten laden")
         KontenLoad()
+        ' The amounts per status need the accounts and their bookings.
+        Konto_set_stati_all()
         ' Loaded right after the accounts and under the same splash message, with no message of
         ' its own.
         BookingJournalLoad()

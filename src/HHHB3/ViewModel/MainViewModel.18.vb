@@ -102,6 +102,8 @@ Namespace HHHB3.ViewModel
                     ' This is the same list as SelectedObject, not a copy, so the selection
                     ' empties as rows are deleted.
                     Dim collectns As List(Of transactions_v01) = v_searchdefinition.SelectedObject
+                    ' The accounts and target accounts of the deleted bookings, for their balances.
+                    Dim lv_konto_ids = collectns.SelectMany(Function(x) {x.konto_id, x.to_konto_id}).ToList()
 
                     ' Removing from a list inside For Each over that same list throws, so this
                     ' loop always takes the first element until none is left.
@@ -114,6 +116,8 @@ Namespace HHHB3.ViewModel
                     Loop
 
                     ' The removals are written in one SaveChanges after all rows are marked.
+                    dbo.SaveChanges()
+                    KontenCalculate(lv_konto_ids)
                     dbo.SaveChanges()
 
                 End If
@@ -191,7 +195,9 @@ Namespace HHHB3.ViewModel
                         Me.Transactions.CommitNew()
 
                         ' SaveChanges runs once per copy, so if a later copy fails, the earlier
-                        ' ones are already stored.
+                        ' ones are already stored, with the balances of the copy's accounts.
+                        dbo.SaveChanges()
+                        KontenCalculate({newtrans.konto_id, newtrans.to_konto_id})
                         dbo.SaveChanges()
 
 

@@ -231,7 +231,9 @@ Namespace HHHB3.ViewModel
                     Transactions.MoveCurrentToLast()
                     Transactions.CommitNew()
                     ' Each copy is saved on its own. If a later save fails, earlier copies are
-                    ' already stored.
+                    ' already stored. A transfer changes its target account as well.
+                    dbo.SaveChanges()
+                    KontenCalculate({newtrns.konto_id, newtrns.to_konto_id})
                     dbo.SaveChanges()
                 Next
             End If
@@ -259,9 +261,13 @@ Namespace HHHB3.ViewModel
             Dim result = Await DialogManager.ShowMessageAsync(TryCast(Application.Current.MainWindow, MainWindow), "Änderungen speichern", "Wollen Sie die Änderungen an der Buchung speichern?", MessageDialogStyle.AffirmativeAndNegative, mySettings)
             If result = MessageDialogResult.Affirmative Then
                 ' Only bookings that pass the consistency check are saved. A failing booking goes
-                ' back to its values from before the edit.
+                ' back to its values from before the edit. The target account is taken before the
+                ' check, which clears it when the type is no longer a transfer.
+                Dim lv_konto_ids As Integer?() = {v_trans.konto_id, v_trans.to_konto_id}
                 If transaction_consistency_checker(v_trans) = True Then
                     v_trans.EndEdit()
+                    dbo.SaveChanges()
+                    KontenCalculate(lv_konto_ids)
                     dbo.SaveChanges()
                 Else
                     v_trans.CancelEdit()

@@ -183,6 +183,11 @@ Partial Public Class MainViewModel
             End While
             vtrans.notify_value_changed()
             dbo.SaveChanges()
+            ' Once the removed lines are gone from the booking, its total and the balances of its
+            ' accounts are recalculated and stored.
+            vtrans.TotAmountCalc()
+            KontenCalculate({vtrans.konto_id, vtrans.to_konto_id})
+            dbo.SaveChanges()
         End If
     End Sub
 

@@ -255,9 +255,7 @@ Namespace HHHB3.ViewModel
 
                         lv_konto_ids.Add(p.konto_id)
                         lv_konto_ids.Add(p.to_konto_id)
-                        For Each kt In __konten.Where(Function(x) lv_konto_ids.Contains(x.kto_id))
-                            kt.Totalamount_Calculate()
-                        Next
+                        KontenCalculate(lv_konto_ids)
                         p.Collection_CollectionChanged(Me, Nothing)
                         dbo.SaveChanges()
                     Else
@@ -273,6 +271,16 @@ Namespace HHHB3.ViewModel
             ChartsLoadAndUpdate()
             Konto_set_stati_all()
             RecalculateAllSavingTargets()
+        End Sub
+
+        ''' <summary>
+        ''' Berechnet die Kontostände der Konten mit diesen Ids neu: Konto und Zielkonto der
+        ''' geänderten Buchungen. Nothing (kein Zielkonto) wird übergangen.
+        ''' </summary>
+        Private Sub KontenCalculate(v_konto_ids As IEnumerable(Of Integer?))
+            For Each kt In __konten.Where(Function(x) v_konto_ids.Contains(x.kto_id))
+                kt.Totalamount_Calculate()
+            Next
         End Sub
 
 #End Region

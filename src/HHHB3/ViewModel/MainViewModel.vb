@@ -468,13 +468,14 @@ Namespace HHHB3.ViewModel
         ''' <summary>
         ''' Returns False for Nothing, for an account with no entries in cvMixedChildren, and when
         ''' anything inside the loop throws, which is logged. Otherwise it returns True. Existing
-        ''' StatusAmounts are cleared first, so a rerun replaces the list rather than adding to it.
+        ''' StatusAmounts are cleared first, also for an account without entries, so a rerun replaces
+        ''' the list rather than adding to it or keeping old sums.
         ''' </summary>
         Private Function Konto_set_stati_do(ByVal v_konto As konto_v01) As Boolean
             If v_konto Is Nothing Then Return False
-            If v_konto.cvMixedChildren.Count = 0 Then Return False
             'Lädt die Statistik-Werte für ein Konto
             If v_konto.StatusAmounts IsNot Nothing Then v_konto.StatusAmounts.Clear()
+            If v_konto.cvMixedChildren.Count = 0 Then Return False
             Try
                 For Each statu As trans_status_v01 In TransStatus
                     If statu.nv_transstatus_trans IsNot Nothing AndAlso statu.nv_transstatus_trans.Count > 0 Then

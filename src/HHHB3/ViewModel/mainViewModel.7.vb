@@ -362,7 +362,8 @@ Partial Public Class MainViewModel
 #Region "Categories each transaction"
 
     ''' <summary>
-    ''' The line is added before TotAmountCalc so the new total includes it. Nothing is saved here.
+    ''' The line is added before TotAmountCalc so the new total includes it, and the balances of the
+    ''' booking's accounts follow. Nothing is saved here.
     ''' </summary>
     Private Sub TransactionCatAdd(ByVal v_trans As transactions_v01)
         Dim lv_t2k = New trans_2_kat
@@ -375,6 +376,7 @@ Partial Public Class MainViewModel
             v_trans.TotAmountCalc()
             v_trans.notify_value_changed()
             dbo.ChangeTracker.DetectChanges()
+            KontenCalculate({v_trans.konto_id, v_trans.to_konto_id})
         Else
             lv_t2k = Nothing
         End If
@@ -421,9 +423,10 @@ Partial Public Class MainViewModel
         If lv_frm.DialogResult Then
             lv_t2k.EndEdit()
             If lv_trans IsNot Nothing Then
-                ' The total is recalculated before SaveChanges so that the stored total includes
-                ' the edited amount.
+                ' The total and the balances of the booking's accounts are recalculated before
+                ' SaveChanges so that the stored values include the edited amount.
                 lv_trans.TotAmountCalc()
+                KontenCalculate({lv_trans.konto_id, lv_trans.to_konto_id})
             End If
             dbo.SaveChanges()
             dbo.ChangeTracker.DetectChanges()
