@@ -255,9 +255,7 @@ Namespace HHHB3.ViewModel
 
                         lv_konto_ids.Add(p.konto_id)
                         lv_konto_ids.Add(p.to_konto_id)
-                        For Each kt In __konten.Where(Function(x) lv_konto_ids.Contains(x.kto_id))
-                            kt.Totalamount_Calculate()
-                        Next
+                        KontenCalculate(lv_konto_ids)
                         p.Collection_CollectionChanged(Me, Nothing)
                         dbo.SaveChanges()
                     Else
@@ -275,13 +273,23 @@ Namespace HHHB3.ViewModel
             RecalculateAllSavingTargets()
         End Sub
 
+        ''' <summary>
+        ''' Berechnet die Kontostände der Konten mit diesen Ids neu: Konto und Zielkonto der
+        ''' geänderten Buchungen. Nothing (kein Zielkonto) wird übergangen.
+        ''' </summary>
+        Private Sub KontenCalculate(v_konto_ids As IEnumerable(Of Integer?))
+            For Each kt In __konten.Where(Function(x) v_konto_ids.Contains(x.kto_id))
+                kt.Totalamount_Calculate()
+            Next
+        End Sub
+
 #End Region
 
 #Region "Wiederholungsbuchungen"
 
         ''' <summary>
         ''' Legt eine Wiederholungsbuchung an. v_obj(0) ist der interne Typname, v_obj(1) optional
-        ''' das Konto. Die erste Fälligkeit ist das Startdatum.
+        ''' das Konto. Die erste Fälligkeit ist das im Dialog gewählte Datum.
         ''' </summary>
         Private Async Sub TransactionRepeatAdd(p As Object())
             Dim lv_frm As New frm_transactionrepeat_addedit
@@ -325,8 +333,6 @@ Namespace HHHB3.ViewModel
                     End If
 
                     If transactionrepeat_consistency_checker(lv_transrep) AndAlso TransactionRepeatConsistencyCheck(lv_transrep) Then
-                        ' The series is first due on its start date.
-                        lv_transrep.faelligkeit = lv_transrep.datum
                         Transactions_Repeat.AddNewItem(lv_transrep)
                         Transactions_Repeat.CommitNew()
                         dbo.SaveChanges()
