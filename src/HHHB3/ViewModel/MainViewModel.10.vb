@@ -754,7 +754,7 @@ Partial Public Class MainViewModel
     ''' </summary>
     Public ReadOnly Property cmdCreateSearchReport As New RelayCommand(Of searchdefinition_v01)(Sub(p As searchdefinition_v01) CreateSearchReport(p), Function(p As searchdefinition_v01) (p IsNot Nothing) AndAlso (p.SearchResults IsNot Nothing) AndAlso (p.SearchResults.Count > 0))
 
-    Public ReadOnly Property cmdSearchMultiEdit As New RelayCommand(Of searchdefinition_v01)(AddressOf SearchMultiEdit, Function(p As searchdefinition_v01) (p IsNot Nothing) AndAlso (p.SelectedObject.Count > 0))
+    Public ReadOnly Property cmdSearchMultiEdit As New RelayCommand(Of searchdefinition_v01)(AddressOf SearchMultiEdit, Function(p As searchdefinition_v01) (p IsNot Nothing) AndAlso (p.SelectedObject IsNot Nothing) AndAlso (p.SelectedObject.Count > 0))
 
     Public ReadOnly Property cmdSearchItemAdd As New RelayCommand(Of searchdefinition_v01)(AddressOf SearchItemAdd, Function(p As searchdefinition_v01) p IsNot Nothing)
 

@@ -76,6 +76,9 @@ Namespace HHHB3.ViewModel
                 ChartsLoadAndUpdate()
                 Konto_set_stati_all()
                 RecalculateAllSavingTargets()
+                ' The menu belongs to the open search page: its search runs again, so the deleted
+                ' rows, the count and the sum leave the page.
+                SearchExecute(TryCast(MenuCurrentObject, searchdefinition_v01))
             End If
         End Sub
 
