@@ -33,14 +33,14 @@ Partial Public Class MainViewModel
         If v_obj Is Nothing Then Exit Sub
         'gets selected konto and status, from the combobox-contentpresentor
         Dim content As ContentPresenter = v_obj(1)
-        ' v_obj(0) is the status name. The Content of v_obj(1) must be a konto_v01, or the cast
-        ' fails.
-        Dim t_status_bez As String = v_obj(0).ToString
+        ' v_obj(0) is the pressed key, the status's shortcut_key. The Content of v_obj(1) must be
+        ' a konto_v01, or the cast fails.
+        Dim t_status_key As String = v_obj(0).ToString
         Dim konto As konto_v01 = content.Content
         'gets selected status
-        Dim t_status = (From x In __status Where x.bezeichnung = t_status_bez).FirstOrDefault
-        'Nothing found, cancel
-        If t_status Is Nothing Then Exit Sub
+        Dim t_status = (From x In __status Where String.Equals(x.shortcut_key, t_status_key, StringComparison.OrdinalIgnoreCase)).FirstOrDefault
+        'Nothing found or no booking selected yet, cancel
+        If t_status Is Nothing OrElse konto.SelectedObject Is Nothing Then Exit Sub
         'Create Dialog
         Dim vdialog As String = "Wollen Sie den Status der gewählten Buchung in {0} ändern?"
         ' Singular text with one placeholder for a single booking. Otherwise the plural text puts
@@ -213,14 +213,14 @@ Partial Public Class MainViewModel
         'Open Dialog
         Dim messresult = Await DialogManager.ShowMessageAsync((From x In System.Windows.Application.Current.Windows.OfType(Of Window) Where x.IsActive).SingleOrDefault(), "Eintrag löschen", mystringbuilder.ToString, MessageDialogStyle.AffirmativeAndNegative, dialoganswerd)
         If messresult = MessageDialogResult.Affirmative Then
-            ' Same re-evaluated query: the loop only ends if removing from DocumentList also drops
-            ' the entry from the passed selection.
-            While vtrans2doc.Count > 0
+            ' A copy, as the passed selection shrinks while entries leave the booking. A document
+            ' of a booking not saved yet is not in DocumentList; it is taken out of the booking.
+            For Each item In vtrans2doc.ToList
                 ' The file is removed from the document folder before its entry is removed from
                 ' the list.
-                DocRepositoryManager(vtrans2doc.First.path, Dokmanager_action.delete)
-                DocumentList.Remove(vtrans2doc.First)
-            End While
+                DocRepositoryManager(item.path, Dokmanager_action.delete)
+                If Not DocumentList.Remove(item) Then vtrans.nv_trans_2_doc.Remove(item)
+            Next
             dbo.SaveChanges()
         End If
     End Sub
