@@ -674,9 +674,11 @@ Namespace HHHB3.ViewModel
                 If Not Await acc_ask_yes_no("Stapel zurücksetzen", "Der Stapel enthält noch nicht durchgeführte Buchungen. Wollen Sie den Stapel trotzdem leeren?") Then Return
             End If
 
-            Do While lv_view.Count > 0
-                lv_view.RemoveAt(0)
-            Loop
+            ' Only the rows: the view also holds the grid's new-row placeholder, which cannot be
+            ' removed.
+            For Each row In lv_view.OfType(Of transactions_stack)().ToList()
+                lv_view.Remove(row)
+            Next
         End Sub
 
 #End Region
