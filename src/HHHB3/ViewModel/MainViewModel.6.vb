@@ -285,7 +285,9 @@ Namespace HHHB3.ViewModel
         End Sub
 
         Private Sub TransactionTemplateCatAdd(v_trans As transactions_template_v01)
-            Dim x_t2k As New transtemp_2_kat
+            ' The parent is set here, as a template not saved yet gets no parent from the
+            ' context; TransactionTemplateCatEdit reads it.
+            Dim x_t2k As New transtemp_2_kat With {.nv_transtemp_2_kat_back = v_trans}
             Dim form_help As New frm_transcat_addedit With {.Title = "Eintrag hinzufügen", .DataContext = x_t2k}
             form_help.ShowDialog()
             ' The split is attached to the template only when the dialog is confirmed.

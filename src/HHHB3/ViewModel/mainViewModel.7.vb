@@ -78,7 +78,9 @@ Partial Public Class MainViewModel
     ''' result (Nothing) counts as a cancel. Nothing is saved here.
     ''' </summary>
     Private Sub TransactionRepeatCatAdd(ByVal v_trans As transactions_repeat_v01)
-        Dim lv_t2k = New transrep_2_kat
+        ' The parent is set here, as a series not saved yet gets no parent from the context;
+        ' TransactionRepeatCatEdit reads it.
+        Dim lv_t2k = New transrep_2_kat With {.transrep = v_trans}
         Dim lv_frm = New frm_transcat_addedit With {.Title = "Eintrag hinzufügen", .DataContext = lv_t2k}
         lv_frm.ShowDialog()
 
@@ -457,6 +459,9 @@ Partial Public Class MainViewModel
     ''' </summary>
     Private Sub TransactionTagDelete(ByVal v_t2tag As trans_tag_v01)
         If v_t2tag Is Nothing Then Return
+        ' A row of a booking not saved yet is not in the context; the grid of the booking dialog
+        ' takes it out of the booking.
+        If dbo.Entry(v_t2tag).State = EntityState.Detached Then Return
 
         dbo.m_trans_tag_v01.Remove(v_t2tag)
         dbo.SaveChanges()
