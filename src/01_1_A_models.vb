@@ -691,6 +691,24 @@ Public Class report_base_v01
             Return GetPropertyValidationError(columnName)
         End Get
     End Property
+
+    ''' <summary>
+    ''' Annotation errors are checked first. After that, a category, receiver or person report
+    ''' needs at least one selected entry, because its run reads the selected ids.
+    ''' </summary>
+    Public Overrides Function IsValid() As Boolean
+        If Validate.Count > 0 Then Return False
+        Select Case type
+            Case "rep_cats"
+                Return Not String.IsNullOrEmpty(selected_category_ids)
+            Case "rep_receiver"
+                Return Not String.IsNullOrEmpty(selected_receiver_ids)
+            Case "rep_person"
+                Return Not String.IsNullOrEmpty(selected_person_ids)
+            Case Else
+                Return True
+        End Select
+    End Function
 #End Region
 
 #Region "Commands"

@@ -455,9 +455,9 @@ Namespace HHHB3.ViewModel
             win.DataContext = newrep
             win.ShowDialog()
 
-            If win.DialogResult = True Then
+            If win.DialogResult = True AndAlso newrep.IsValid Then
                 ' The report is added to the view and the context only when the dialog returns
-                ' True.
+                ' True and the report is valid.
                 Me.Reports.AddNewItem(newrep)
                 Me.Reports.CommitNew()
                 dbo.SaveChanges()
