@@ -25,6 +25,49 @@ Namespace HHHB3.ViewModel
     Partial Public Class MainViewModel
 
         ''' <summary>
+        ''' diese function sollte direkt anstelle der funktion add_receiver ausgeführt werden
+        ''' dadurch wird für den entsprechenden vorgang kein modal dialog angeboten
+        ''' </summary>
+        ''' <param name="v_bezeichnung"></param>
+        ''' <returns></returns>
+        Private Async Function add_receiver_direct(ByVal v_bezeichnung As String) As Task(Of Integer)
+            ' An empty, blank or missing name returns 0 without asking (the receiver's Required name
+            ' would refuse it on saving). Callers treat 0 as a booking without a payee.
+            If Not String.IsNullOrWhiteSpace(v_bezeichnung) Then
+                Dim msg As New Text.StringBuilder
+                msg.AppendLine($"Wollen Sie den neuen Empfänger {v_bezeichnung} anlegen?")
+                msg.AppendLine("Hinweis: Wenn Sie keinen neuen Empfänger anlegen wird die Buchung ohne Angabe eines Empfängers durchgeführt.")
+                Dim mySettings As New MetroDialogSettings() With {
+                                                    .AffirmativeButtonText = "Ja",
+                                                    .NegativeButtonText = "Nein"
+                                                }
+                Dim result = Await DialogManager.ShowMessageAsync(Application.Current.MainWindow, "Empfänger anlegen", msg.ToString, MessageDialogStyle.AffirmativeAndNegative, mySettings)
+
+                ' Any answer other than "Ja" also returns 0, so closing the dialog counts as
+                ' "Nein".
+                If result = MessageDialogResult.Affirmative Then
+                    ' neuer empfänger soll auch angelegt werden
+                    Dim new_rec As New receiver_v01 With {
+                        .aktiv = True,
+                        .bezeichnung = v_bezeichnung,
+                        .predefined = False
+                    }
+                    Receivers_Aktiv.AddNewItem(new_rec)
+                    Receivers_Aktiv.CommitNew()
+                    ' rec_id is read only after SaveChanges, so a key filled in by the database is
+                    ' already set on new_rec.
+                    dbo.SaveChanges()
+                    Return new_rec.rec_id
+                Else
+                    ' der neue empfänger soll nicht angelegt werden
+                    Return 0
+                End If
+            Else
+                Return 0
+            End If
+        End Function
+
+        ''' <summary>
         '''löschen einer auswahl von TRANSACTIONS vom SEARCH
         '''bei regulärer ausführung werden die hauptpageviews neugeladen (ansonsten von transactions nur soviel wieviel momentan angezeigt werden)
         ''' </summary>

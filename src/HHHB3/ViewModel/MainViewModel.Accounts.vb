@@ -729,16 +729,12 @@ Namespace HHHB3.ViewModel
             Dim lv_receiver = TryCast(selectedItem, receiver_v01)
             If lv_receiver IsNot Nothing Then Return lv_receiver.rec_id
 
-            Dim lv_new As New receiver_v01 With {.aktiv = True, .bezeichnung = text, .predefined = False}
-            If Await add_lookup_direct(text, lv_new, Receivers_Aktiv, "Empfänger", "den neuen Empfänger", "keinen neuen Empfänger", "eines Empfängers") Then
-                Return lv_new.rec_id
-            End If
-            Return 0
+            Return Await add_receiver_direct(text)
         End Function
 
         ''' <summary>
-        ''' Fragt, ob ein neuer Eintrag (Empfänger, Person, Status) mit dem eingegebenen Namen
-        ''' angelegt werden soll, und legt v_new_item dann über die View an und speichert; die Id
+        ''' Fragt wie add_receiver_direct, ob ein neuer Eintrag (Person, Status) mit dem eingegebenen
+        ''' Namen angelegt werden soll, und legt v_new_item dann über die View an und speichert; die Id
         ''' ist danach gesetzt. Für den gerade laufenden Vorgang wird kein eigener Dialog angeboten.
         ''' </summary>
         Private Async Function add_lookup_direct(v_bezeichnung As String, v_new_item As Object, v_view As ListCollectionView,
