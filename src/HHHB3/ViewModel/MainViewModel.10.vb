@@ -65,11 +65,6 @@ Partial Public Class MainViewModel
 
 #Region "Datenbank innerhalb des Programms öffnen"
 
-#Region "Properties"
-
-
-#End Region
-
 #Region "Commands"
     ''' <summary>
     ''' Mit diesem Command wird die Programminterne Erstellung einer neuen Datenbank durchgeführt
@@ -585,23 +580,9 @@ Partial Public Class MainViewModel
 
 #End Region
 
-#Region "Context aufbauen"
-
-
-
-
-
-
-
-#End Region
-
 #End Region
 
 #Region "Ordner verwalten"
-
-#Region "Properties"
-
-#End Region
 
 #Region "Commands"
 
@@ -629,10 +610,6 @@ Partial Public Class MainViewModel
 
 #Region "Programmnachrichten und Hinweise verwalten"
 
-
-#Region "Properties"
-
-#End Region
 
 #Region "Commands"
 
@@ -831,10 +808,6 @@ Partial Public Class MainViewModel
 
 #Region "Buchungsvorlagen verwalten"
 
-#Region "Properties"
-
-#End Region
-
 #Region "Commands"
 
     Public ReadOnly Property cmdTransactionTemplateAdd As New RelayCommand(Of Object())(AddressOf TransactionTemplateAdd, AddressOf TransactionTemplateAddCanExecute)
@@ -875,10 +848,6 @@ Partial Public Class MainViewModel
 #End Region
 
 #Region "Wiederholungsbuchungen verwalten"
-
-#Region "Properties"
-
-#End Region
 
 #Region "Commands"
 
@@ -921,10 +890,6 @@ Partial Public Class MainViewModel
 #End Region
 
 #Region "Buchungsübersicht"
-
-#Region "PROPERTIES"
-
-#End Region
 
 #Region "Commands"
     '----------------------------------------------------------------------------------------------------------------------
@@ -988,10 +953,6 @@ Partial Public Class MainViewModel
 
 #Region "Kategorien verwalten"
 
-#Region "Properties"
-
-#End Region
-
 #Region "Commands"
 
     Public ReadOnly Property cmdCategoryMainAdd As New RelayCommand(AddressOf CategoryMainAdd)
@@ -1011,10 +972,6 @@ Partial Public Class MainViewModel
 
 #Region "Tags Logik"
 
-#Region "Properties"
-
-#End Region
-
 #Region "Commands"
 
     Public ReadOnly Property cmdTagImage As New RelayCommand(Of tags_v01)(AddressOf TagImage, Function(p As tags_v01) p IsNot Nothing)
@@ -1024,11 +981,6 @@ Partial Public Class MainViewModel
 #End Region
 
 #Region "Personen Logik"
-
-#Region "Properties"
-
-
-#End Region
 
 #Region "Commands"
 
@@ -1111,18 +1063,6 @@ Partial Public Class MainViewModel
 
 #End Region
 
-#Region "TypenGlobal"
-
-
-#End Region
-
-#Region "Filter Udn ListManagement"
-
-
-
-#End Region
-
-
 #End Region
 
 #End Region
@@ -1137,16 +1077,6 @@ Partial Public Class MainViewModel
 
 #End Region
 
-
-#Region "Properties"
-
-
-
-
-
-
-
-#End Region
 
 #Region "Commands"
     ''' <summary>

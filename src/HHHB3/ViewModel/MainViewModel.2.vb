@@ -32,16 +32,6 @@ Partial Public Class MainViewModel
         End Set
     End Property
 
-
-
-
-
-
-
-
-
-
-
     Private v_menucurrentobject As Object
     Public Property MenuCurrentObject As Object
         Get

@@ -134,14 +134,6 @@ Namespace HHHB3.ViewModel
 
 #Region "Transactions_Template"
 
-
-
-
-
-
-
-
-
         Private Sub ExecuteTransactionTemp(v_seltemplate As transactions_template_v01)
             Dim a_trans As New transactions_v01
             If v_seltemplate IsNot Nothing Then
@@ -434,18 +426,6 @@ Namespace HHHB3.ViewModel
                 End If
             End If
         End Sub
-
-
-
-
-
-
-
-
-
-
-
-
 
         ''' <summary>
         ''' 08.08.2019 checkt, ob property eine inhalt hat. wenn nicht, wird er gesetzt. Kann irgendwann entfernt werden

@@ -371,11 +371,6 @@ Namespace HHHB3.ViewModel
 			End If
 		End Sub
 
-
-
-
-
-
 		''' <summary>
 		''' The document type selects which of the three settings paths is read as the dialog's
 		''' start folder and then overwritten.

@@ -248,18 +248,6 @@ Partial Public Class MainViewModel
 
     End Sub
 
-
-
-
-
-
-
-
-
-
-
-
-
     Private Sub AddDB2Fav(v_db As cls_lastdb)
 
         If v_db IsNot Nothing Then
@@ -532,14 +520,6 @@ Partial Public Class MainViewModel
 #End Region
 #Region "balancer section"
 
-
-
-
-
-
-
-
-
     Private Sub BalancerKontoAdd(v_konto As konto_v01)
         If v_konto IsNot Nothing Then
             With MenuBalancer
@@ -555,10 +535,6 @@ Partial Public Class MainViewModel
         End If
 
     End Sub
-
-
-
-
 
     Private Sub BalancerKontoAddAll()
         With MenuBalancer

@@ -230,16 +230,6 @@ Partial Public Class MainViewModel
 
 #End Region
 
-#Region "Commands"
-
-
-
-
-
-
-
-#End Region
-
 #Region "Methods"
 
     ''' <summary>
@@ -637,11 +627,6 @@ Partial Public Class MainViewModel
         End If
 
     End Sub
-
-#End Region
-
-#Region "Commands"
-
 
 #End Region
 
