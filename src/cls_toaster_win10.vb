@@ -26,15 +26,9 @@ Public Class cls_toaster_win10
             Exit Sub
         End If
 
-        Dim lv_panel As New StackPanel With {.Orientation = Orientation.Horizontal}
-        Dim lv_bitmap = toast_image(v_image)
-        If lv_bitmap IsNot Nothing Then
-            lv_panel.Children.Add(New Image With {.Source = lv_bitmap, .Width = 48, .Height = 48, .Margin = New Thickness(0, 0, 12, 0), .VerticalAlignment = VerticalAlignment.Top})
-        End If
-        Dim lv_texts As New StackPanel With {.Width = If(lv_bitmap Is Nothing, 300, 240)}
+        Dim lv_texts As New StackPanel With {.Width = 300}
         lv_texts.Children.Add(New TextBlock With {.Text = v_title, .FontWeight = FontWeights.Bold, .FontSize = 14, .Foreground = Brushes.White, .TextWrapping = TextWrapping.Wrap})
         lv_texts.Children.Add(New TextBlock With {.Text = v_text, .FontSize = 12, .Foreground = Brushes.Gainsboro, .TextWrapping = TextWrapping.Wrap, .Margin = New Thickness(0, 4, 0, 0)})
-        lv_panel.Children.Add(lv_texts)
 
         Dim lv_toast As New Window With {
             .WindowStyle = WindowStyle.None,
@@ -46,7 +40,7 @@ Public Class cls_toaster_win10
             .Background = New SolidColorBrush(Color.FromRgb(&H1F, &H1F, &H1F)),
             .BorderBrush = Brushes.DimGray,
             .BorderThickness = New Thickness(1),
-            .Content = New Border With {.Padding = New Thickness(16), .Child = lv_panel},
+            .Content = New Border With {.Padding = New Thickness(16), .Child = lv_texts},
             .Left = SystemParameters.WorkArea.Right,
             .Top = SystemParameters.WorkArea.Bottom
         }
@@ -67,19 +61,5 @@ Public Class cls_toaster_win10
 
         If v_sound Then System.Media.SystemSounds.Asterisk.Play()
     End Sub
-
-    ''' <summary>
-    ''' Das Bild des Hinweises aus einem Dateipfad oder einer URI; Nothing, wenn keines angegeben ist
-    ''' oder es sich nicht laden lässt.
-    ''' </summary>
-    Private Shared Function toast_image(v_image As String) As ImageSource
-        If String.IsNullOrEmpty(v_image) Then Return Nothing
-        Try
-            Return New BitmapImage(New Uri(v_image, UriKind.RelativeOrAbsolute))
-        Catch ex As Exception
-            cls_logger.v_logger.Error("Toaster: Bild konnte nicht geladen werden: " & v_image & " " & ex.Message)
-            Return Nothing
-        End Try
-    End Function
 
 End Class

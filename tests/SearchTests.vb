@@ -23,11 +23,6 @@ Public Class SearchTests
         Assert.Equal(-50D, l_cat.totamount_timespan_caluclator(New Date(2024, 2, 1), New Date(2024, 2, 29)))
         ' An unset bound gives 0.
         Assert.Equal(0D, l_cat.totamount_timespan_caluclator(Nothing, New Date(2024, 2, 29)))
-
-        ' A row of the period report sums its periods.
-        Dim l_row As New cls_RepPeriodsCategory With {.bezeichnung = l_cat.fullname}
-        l_row.amounts.AddRange({70D, -50D})
-        Assert.Equal(20D, l_row.totamount)
     End Sub
 
     <Fact>

@@ -100,8 +100,8 @@ Partial Public Class MainViewModel
                         out_from_date = out_to_date.AddDays(1)
                     Next
                 End With
-                ' The new values are saved before the editor opens, so cancelling the editor keeps
-                ' them.
+                ' The new values are saved before the editor opens, so cancelling the edit of an
+                ' existing line keeps them; cancelling an add removes the line with them below.
                 dbo.SaveChanges()
             End If
 
@@ -125,6 +125,10 @@ Partial Public Class MainViewModel
                 v_b2c.EndEdit()
                 dbo.Entry(v_b2c).State = EntityState.Modified
                 dbo.SaveChanges()
+            ElseIf v_categories IsNot Nothing Then
+                v_b2c.CancelEdit()
+                BudgetBudCatRemove(v_b2c)
+                Exit Sub
             Else
                 v_b2c.CancelEdit()
             End If
@@ -149,27 +153,34 @@ Partial Public Class MainViewModel
                                                                 $"Wollen Sie die Kategorie {v_b2c.nv_category_2_budcat_back.fullname} wirklich aus dem Budget entfernen?",
                                                                MessageDialogStyle.AffirmativeAndNegative, mySettings)
 
-            ' The values are deleted and saved first, so the category row is deleted only after
-            ' its value rows are gone.
             If result = MessageDialogResult.Affirmative Then
-                Dim v_budget = v_b2c.nv_budget_2_budcat_back
-                ' Soll-Werte löschen:
-                If v_b2c.nv_budget2cat_2_value IsNot Nothing Then
-                    If v_b2c.nv_budget2cat_2_value.Count > 0 Then
-                        While v_b2c.nv_budget2cat_2_value.Count > 0
-                            dbo.Entry(v_b2c.nv_budget2cat_2_value.First).State = EntityState.Deleted
-                        End While
-                        dbo.SaveChanges()
-                    End If
-                End If
-
-                ' Jetzt die Kategorie löschen:
-                dbo.Entry(v_b2c).State = EntityState.Deleted
-                dbo.SaveChanges()
-                v_budget?.notify_changes()
+                BudgetBudCatRemove(v_b2c)
             End If
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the line and its period values and refreshes the budget's sums.
+    ''' </summary>
+    Private Sub BudgetBudCatRemove(v_b2c As budget_2_cat_v01)
+        ' The values are deleted and saved first, so the category row is deleted only after
+        ' its value rows are gone.
+        Dim v_budget = v_b2c.nv_budget_2_budcat_back
+        ' Soll-Werte löschen:
+        If v_b2c.nv_budget2cat_2_value IsNot Nothing Then
+            If v_b2c.nv_budget2cat_2_value.Count > 0 Then
+                While v_b2c.nv_budget2cat_2_value.Count > 0
+                    dbo.Entry(v_b2c.nv_budget2cat_2_value.First).State = EntityState.Deleted
+                End While
+                dbo.SaveChanges()
+            End If
+        End If
+
+        ' Jetzt die Kategorie löschen:
+        dbo.Entry(v_b2c).State = EntityState.Deleted
+        dbo.SaveChanges()
+        v_budget?.notify_changes()
     End Sub
 
     Private Async Sub BudgetCategorySetDivided(v_b2c As budget_2_cat_v01)
