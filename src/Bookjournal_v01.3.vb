@@ -217,7 +217,7 @@ Public Class bookjournal_v01
             ' There is no equality check, so every assignment replaces the list and raises a
             ' notification.
             m_SelectedObject = value
-            Me.NotifyPropertyChanged("SelectedObjects()")
+            Me.NotifyPropertyChanged("SelectedObjects")
         End Set
     End Property
 
@@ -364,7 +364,7 @@ Public Class bookjournal_v01
         Set
             If v_isclosed <> Value Then
                 v_isclosed = Value
-                Me.NotifyPropertyChanged("isClosed")
+                Me.NotifyPropertyChanged("IsClosed")
             End If
         End Set
     End Property
