@@ -117,7 +117,7 @@ Public Class budget2cat_2_value_v01
                 Return 0D
             End If
 
-            If Me.nv_budget_2_cat_back.nv_category_2_budcat_back Is Nothing Then Return 0D
+            If Me.nv_budget_2_cat_back Is Nothing OrElse Me.nv_budget_2_cat_back.nv_category_2_budcat_back Is Nothing Then Return 0D
 
             Dim c As category_v01 = Me.nv_budget_2_cat_back.nv_category_2_budcat_back
 
