@@ -169,6 +169,10 @@ Namespace HHHB3.ViewModel
 
         End Select
 
+        If msgResult <> MessageDialogResult.Affirmative Then
+          Exit Sub
+        End If
+
         'Sagen wieviele gefunden wurden und nachfragen, ob die direkt übernommen werden sollen
         Dim msgResult2 = Await DialogManager.ShowMessageAsync(myWindow, "Prüfungsergebnis", $"Prüfung abgeschlossen. Es wurden {myPossibleLinks} mögliche Verknüpfungen und {myNewButtons} neue Buchungen gefunden", MessageDialogStyle.AffirmativeAndNegative, mySettingsMessageDialog)
 
@@ -253,7 +257,7 @@ Namespace HHHB3.ViewModel
         Else
           myAction = "Ignorieren"
         End If
-        mySb.AppendLine($"{myAction} / {myEntry.datum.ToShortDateString} / {String.Format(myEntry.value.ToString(), "2C")}")
+        mySb.AppendLine($"{myAction} / {myEntry.datum.ToShortDateString} / {String.Format("{0:C2}", myEntry.value)}")
       Next
 
 
