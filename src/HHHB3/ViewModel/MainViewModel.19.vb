@@ -39,7 +39,8 @@ Namespace HHHB3.ViewModel
 
             Dim result As MessageDialogResult = Await DialogManager.ShowMessageAsync(v_mainwindow, "Manuelle Durchführung bestätigen", "Nächstes Event der selektierten Buchung durchführen?", MessageDialogStyle.AffirmativeAndNegative, v_dialogsettings)
             If result <> MessageDialogResult.Affirmative Then Return
-            If trans_rep_execute(i_trans) = True Then
+            If (i_trans.rep_count_infinite = True OrElse i_trans.rep_act_count < i_trans.rep_max_count) AndAlso trans_rep_execute(i_trans) = True Then
+                If i_trans.rep_count_infinite <> True Then i_trans.rep_act_count += 1
                 ' First throws if no timeframe has this id, unlike FirstOrDefault in the batch
                 ' run, which skips the series instead.
                 Dim __timeframe As cls_timeframe = __timeframes.First(Function(x) x.Id = i_trans.rep_timeframe_id)
