@@ -71,7 +71,7 @@ Namespace HHHB3.ViewModel
 
                 ' Reassigning Filter re-runs the predicate over all items, so folders whose state
                 ' changed move between the active and inactive views.
-                If Me.Folders_Aktiv.IsAddingNew = False Or Me.Folders_Aktiv.IsEditingItem = True Then
+                If Me.Folders_Aktiv.IsAddingNew = False AndAlso Me.Folders_Aktiv.IsEditingItem = False Then
                     Me.Folders_Aktiv.Filter = AddressOf Filters.FoldersAktiv
                 End If
 
@@ -81,7 +81,7 @@ Namespace HHHB3.ViewModel
                 If Me.Folders_Inaktiv.MoveCurrentToNext = False Then
                     Me.Folders_Inaktiv.MoveCurrentToPrevious()
                 End If
-                If Me.Folders_Inaktiv.IsAddingNew = False Or Me.Folders_Inaktiv.IsEditingItem = True Then
+                If Me.Folders_Inaktiv.IsAddingNew = False AndAlso Me.Folders_Inaktiv.IsEditingItem = False Then
                     Me.Folders_Inaktiv.Filter = AddressOf Filters.FoldersInAktiv
                 End If
             End If
@@ -470,11 +470,11 @@ Namespace HHHB3.ViewModel
 
         Private Sub ReportDo(v_rep As report_base_v01)
 
-            Me.GlobalBusy = True
-
             If v_rep Is Nothing Then
                 Exit Sub
             End If
+
+            Me.GlobalBusy = True
 
             ' These keys must match Item1 in UpdateReportsAvailable. An unknown type only writes a
             ' log entry and builds nothing.
