@@ -232,7 +232,7 @@ Namespace HHHB3.ViewModel
             Else
                 With v_transtemplate
                     'empfänger erst nach typ checken -> konsistenzcheck
-                    a_transtyp = __typen.First(Function(x) x.typ_id = v_transtemplate.transtyp_id)
+                    a_transtyp = __typen.FirstOrDefault(Function(x) x.typ_id = v_transtemplate.transtyp_id)
                     If a_transtyp Is Nothing Then
                         transactiontemplate_consistency_checker = False
                     Else
@@ -487,7 +487,7 @@ Namespace HHHB3.ViewModel
             Else
                 With v_transrep
                     'empfänger erst nach typ checken -> konsistenzcheck
-                    a_transtyp = __typen.First(Function(x) x.typ_id = v_transrep.transtyp_id)
+                    a_transtyp = __typen.FirstOrDefault(Function(x) x.typ_id = v_transrep.transtyp_id)
                     If a_transtyp Is Nothing Then
                         transactionrepeat_consistency_checker = False
                     Else
