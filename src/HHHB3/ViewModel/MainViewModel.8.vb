@@ -131,7 +131,7 @@ Namespace HHHB3.ViewModel
 				If Not (Me.Tags_Aktiv.MoveCurrentToNext()) Then
 					Me.Tags_Aktiv.MoveCurrentToPrevious()
 				End If
-				If (Not Me.Tags_Aktiv.IsAddingNew Or Me.Tags_Aktiv.IsEditingItem) Then
+				If Not (Me.Tags_Aktiv.IsAddingNew Or Me.Tags_Aktiv.IsEditingItem) Then
 					' Reassigning Filter re-runs ObjAktiv on every item, so rows whose active
 					' state changed enter or leave the active view. WPF refuses a Filter change
 					' while an AddNew transaction is open.
@@ -226,7 +226,7 @@ Namespace HHHB3.ViewModel
 				If Not (Me.Persons_Aktiv.MoveCurrentToNext()) Then
 					Me.Persons_Aktiv.MoveCurrentToPrevious()
 				End If
-				If (Not Me.Persons_Aktiv.IsAddingNew Or Me.Persons_Aktiv.IsEditingItem) Then
+				If Not (Me.Persons_Aktiv.IsAddingNew Or Me.Persons_Aktiv.IsEditingItem) Then
 					Me.Persons_Aktiv.Filter = AddressOf Filters.ObjAktiv
 					' The sort is cleared before it is added again, so repeated collection changes
 					' do not pile up duplicate sort descriptions.
@@ -461,7 +461,7 @@ Namespace HHHB3.ViewModel
 				If Not (Me.Receivers_Aktiv.MoveCurrentToNext()) Then
 					Me.Receivers_Aktiv.MoveCurrentToPrevious()
 				End If
-				If (Not Me.Receivers_Aktiv.IsAddingNew Or Me.Receivers_Aktiv.IsEditingItem) Then
+				If Not (Me.Receivers_Aktiv.IsAddingNew Or Me.Receivers_Aktiv.IsEditingItem) Then
 					Me.Receivers_Aktiv.Filter = AddressOf Filters.ObjAktiv
 					Me.Receivers_Aktiv.SortDescriptions.Clear()
 					Me.Receivers_Aktiv.SortDescriptions.Add(New ComponentModel.SortDescription("bezeichnung", ComponentModel.ListSortDirection.Ascending))
@@ -521,6 +521,7 @@ Namespace HHHB3.ViewModel
 			Dim used_icons As String = mod_help.GetValueFromRegistryKey("used_icons")
 			If used_icons = String.Empty Then
 				mod_help.SetValueFromRegistryKey("used_icons", "win10")
+				used_icons = "win10"
 			End If
 
 			current_imageset = AppIcons.ImageSets.Where(Function(w) w.Key = used_icons).FirstOrDefault
@@ -535,13 +536,13 @@ Namespace HHHB3.ViewModel
 			If v_accent = "" And v_theme = "" Then
 				Return False
 			ElseIf v_accent = "" Then
-				ThemeManager.ChangeAppStyle(Application.Current, ThemeManager.GetAccent(v_style.Item2.ToString), ThemeManager.GetAppTheme(v_theme))
+				ThemeManager.ChangeAppStyle(Application.Current, ThemeManager.GetAccent(v_style.Item2.Name), ThemeManager.GetAppTheme(v_theme))
 				' Fluent.Ribbon has its own theme manager, so each change is applied twice to keep
 				' the ribbon in step with the MahApps window.
-				Fluent.ThemeManager.ChangeAppStyle(Application.Current, Fluent.ThemeManager.GetAccent(v_style.Item2.ToString), Fluent.ThemeManager.GetAppTheme(v_theme))
+				Fluent.ThemeManager.ChangeAppStyle(Application.Current, Fluent.ThemeManager.GetAccent(v_style.Item2.Name), Fluent.ThemeManager.GetAppTheme(v_theme))
 			ElseIf v_theme = "" Then
-				ThemeManager.ChangeAppStyle(Application.Current, ThemeManager.GetAccent(v_accent), ThemeManager.GetAppTheme(v_style.Item1.ToString))
-				Fluent.ThemeManager.ChangeAppStyle(Application.Current, Fluent.ThemeManager.GetAccent(v_accent), Fluent.ThemeManager.GetAppTheme(v_style.Item1.ToString))
+				ThemeManager.ChangeAppStyle(Application.Current, ThemeManager.GetAccent(v_accent), ThemeManager.GetAppTheme(v_style.Item1.Name))
+				Fluent.ThemeManager.ChangeAppStyle(Application.Current, Fluent.ThemeManager.GetAccent(v_accent), Fluent.ThemeManager.GetAppTheme(v_style.Item1.Name))
 			Else
 				ThemeManager.ChangeAppStyle(Application.Current, ThemeManager.GetAccent(v_accent), ThemeManager.GetAppTheme(v_theme))
 				Fluent.ThemeManager.ChangeAppStyle(Application.Current, Fluent.ThemeManager.GetAccent(v_accent), Fluent.ThemeManager.GetAppTheme(v_theme))
