@@ -63,7 +63,7 @@ Partial Public Class MainViewModel
             If TransStatus_Aktiv.MoveCurrentToNext = False Then
                 TransStatus_Aktiv.MoveCurrentToPrevious()
             End If
-            If Not TransStatus_Aktiv.IsAddingNew Or TransStatus_Aktiv.IsEditingItem Then
+            If Not (TransStatus_Aktiv.IsAddingNew Or TransStatus_Aktiv.IsEditingItem) Then
                 TransStatus_Aktiv.Filter = New Predicate(Of Object)(AddressOf Me.Filters.ObjAktiv)
             End If
         End If
@@ -260,7 +260,7 @@ Partial Public Class MainViewModel
                     dbo.SaveChanges()
                 End If
                 Return True
-            Else
+            ElseIf v_typ_etr.Count = 0 Then
                 'Add a new Element
                 Dim v_typ As trans_typ_v01
                 v_typ = New trans_typ_v01
@@ -273,6 +273,8 @@ Partial Public Class MainViewModel
                 TransTypen.CommitNew()
                 dbo.SaveChanges()
                 Return True
+            Else
+                Return False
             End If
 
         Catch ex As Exception
