@@ -201,9 +201,9 @@ Namespace HHHB3.ViewModel
                                                                                                        .BorderThickness = New Thickness(1, 1, 1, 1),
                                                                                                        .Padding = New Thickness(3),
                                                                                                        .Background = If(l_row_count Mod 2 = 0, l_colorbrush_justrow, l_colorbrush_oddrow)}
-                        ' This border is added even when the booking has no status or status
-                        ' display is off. The cell keeps its frame and background, and the
-                        ' following cells keep their column index.
+                        ' This border is added even when the booking has no status. When status
+                        ' display is off the column is removed, so no cell is added and the
+                        ' following cells keep matching the column definitions.
                         Grid.SetColumn(lo_border, column_index)
                         Grid.SetRow(lo_border, .RowDefinitions.Count - 1)
                         If li.nv_transstatus_trans_back IsNot Nothing Then
@@ -219,8 +219,8 @@ Namespace HHHB3.ViewModel
                                 lo_image = Nothing
                             End If
                         End If
-                        .Children.Add(lo_border)
-                        column_index += 1
+                        If SettingsCurrent.active_status Then .Children.Add(lo_border)
+                        If SettingsCurrent.active_status Then column_index += 1
                         lo_border = Nothing
                         'Status
                         'Datum
@@ -313,7 +313,7 @@ Namespace HHHB3.ViewModel
                         Grid.SetColumn(lo_border, column_index) 'Grid-Element platzieren
                         Grid.SetRow(lo_border, .RowDefinitions.Count - 1)
                         ' As with Status, the empty bordered cell is still added when there is no
-                        ' receiver or receivers are switched off.
+                        ' receiver, but not when receivers are switched off.
                         If li.nv_receiver_trans_back IsNot Nothing Then
                             If SettingsCurrent.active_receiver Then
                                 lo_text = New System.Windows.Controls.TextBlock() With {
@@ -325,9 +325,9 @@ Namespace HHHB3.ViewModel
                                 lo_text = Nothing
                             End If
                         End If
-                        .Children.Add(lo_border)
+                        If SettingsCurrent.active_receiver Then .Children.Add(lo_border)
                         lo_border = Nothing
-                        column_index += 1
+                        If SettingsCurrent.active_receiver Then column_index += 1
                         'Empfänger
                         'zu Konto
                         lo_border = New System.Windows.Controls.Border() With {.BorderBrush = Brushes.Black,
@@ -369,9 +369,9 @@ Namespace HHHB3.ViewModel
                                 lo_text = Nothing
                             End If
                         End If
-                        .Children.Add(lo_border)
+                        If SettingsCurrent.active_person Then .Children.Add(lo_border)
                         lo_border = Nothing
-                        column_index += 1
+                        If SettingsCurrent.active_person Then column_index += 1
                         'Person
                         'Kommentar (Summe-Contentanzeige)
                         lo_border = New System.Windows.Controls.Border() With {.BorderBrush = Brushes.Black,
@@ -432,6 +432,8 @@ Namespace HHHB3.ViewModel
             If idpSource Is Nothing Then
                 cls_logger.v_logger.Error("Umwandlung von v_report.ReportDocument in Paginator failed")
                 v_report.cmdClose.Execute(Nothing)
+                PrtQueue.Dispose()
+                prtserver.Dispose()
                 Exit Sub
             End If
             Dim myPrintableArea As PrintDocumentImageableArea = Nothing
@@ -450,6 +452,8 @@ Namespace HHHB3.ViewModel
                 xpsdw.Write(dp, PrtTicket)
             End If
             v_report.cmdClose.Execute(Nothing)
+            PrtQueue.Dispose()
+            prtserver.Dispose()
 
         End Sub
 
