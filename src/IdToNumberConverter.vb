@@ -75,9 +75,8 @@ Public Class konto_id_converter
         ' CollectionView ist noch nicht geladen.
         If values.Length <> 2 OrElse values(0).ToString() = "0" OrElse values(0) Is DependencyProperty.UnsetValue OrElse values(0) Is Nothing OrElse values(1) Is Nothing OrElse values(1) Is DependencyProperty.UnsetValue Then Return Nothing
 
-        ' Convert.ToInt16 limits IDs to -32768..32767. A larger ID throws OverflowException and a
-        ' non-numeric value throws FormatException.
-        Dim sa As Integer = System.Convert.ToInt16(values(0))
+        ' Convert.ToInt32 accepts any Integer ID; a non-numeric value throws FormatException.
+        Dim sa As Integer = System.Convert.ToInt32(values(0))
 
         ' Anything other than a ListCollectionView yields Nothing here, and the filter assignment
         ' then throws.
@@ -91,10 +90,11 @@ Public Class konto_id_converter
         ' the filter.
         Dim temp_konto As konto_v01 = CType(temp_view_konten.CurrentItem, konto_v01)
 
-        ' The filter is cleared only when exactly one account matches. With no match or with
-        ' duplicates, the view stays filtered to this ID and Nothing is returned.
-        If temp_view_konten.Count = 1 Then
-            temp_view_konten.Filter = Nothing
+        ' The filter is always cleared again. With no match or with duplicates, Nothing is
+        ' returned.
+        Dim match_count As Integer = temp_view_konten.Count
+        temp_view_konten.Filter = Nothing
+        If match_count = 1 Then
             ' ReturnSymbol wins over ReturnFullname when both are set.
             If ReturnSymbol = True Then
                 Return ByteToImage(temp_konto.symbol_ever)
@@ -216,8 +216,8 @@ Public Class emptystringtovisibilityconverter
     Implements IValueConverter
 
     Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
-        ' value must be a non-null String; Nothing or another type throws.
-        If DirectCast(value, String).Length = 0 Then
+        ' Nothing or an empty String collapses; another type throws.
+        If String.IsNullOrEmpty(DirectCast(value, String)) Then
             Return Visibility.Collapsed
         Else
             Return Visibility.Visible
