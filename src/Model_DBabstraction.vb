@@ -373,7 +373,7 @@ Partial Public Class transrep_tag_v01
         Set(value As transactions_repeat_v01)
             If v_nv_transrep_transtag_back IsNot value Then
                 v_nv_transrep_transtag_back = value
-                NotifyPropertyChanged("nv_transrep_transtag_back")
+                NotifyPropertyChanged("nv_trans_transtag_back")
             End If
         End Set
     End Property
