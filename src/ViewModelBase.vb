@@ -433,11 +433,8 @@ Public Class transactions_stack
             End Select
 
             'Datenfehlerkennung
-            If String.IsNullOrEmpty(errorText) Then
-                Me.v_haserrors = False
-            Else
-                Me.v_haserrors = True
-            End If
+            Me.v_haserrors = (cont_amount = 0 OrElse cont_category_id = 0)
+            Me.NotifyPropertyChanged("hasErrors")
             'Return the error string for that column.
             Return errorText
         End Get
