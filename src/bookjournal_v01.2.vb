@@ -238,7 +238,7 @@ Public Class bookjournal_v01
             ' Unlike the other setters, this one raises a notification on every assignment,
             ' even when the same list is assigned again.
             m_SelectedObject = value
-            NotifyPropertyChanged("SelectedObjects()")
+            NotifyPropertyChanged("SelectedObjects")
         End Set
     End Property
     Private m_SelectedObject As IList(Of bookjournal_entry_v01)
@@ -359,7 +359,7 @@ Public Class bookjournal_v01
         Set(value As Boolean)
             If Not _isclosed = value Then
                 _isclosed = value
-                NotifyPropertyChanged("isClosed")
+                NotifyPropertyChanged("IsClosed")
             End If
         End Set
     End Property
@@ -381,8 +381,8 @@ Public Class bookjournal_v01
 
     Public Sub Close()
         IsClosed = True
-        ' The setter announces the change under the name isClosed, so this line is what raises
-        ' IsClosed for bindings. It also fires when the journal was already closed.
+        ' The setter raises IsClosed on a change, and this line raises it once more for
+        ' bindings. It also fires when the journal was already closed.
         NotifyPropertyChanged("IsClosed")
     End Sub
 End Class
