@@ -78,6 +78,8 @@ Public Class category_v01
             If v_color_use <> value Then
                 v_color_use = value
                 NotifyPropertyChanged("color_use")
+                NotifyPropertyChanged("color")
+                NotifyPropertyChanged("solid_color")
             End If
         End Set
     End Property
