@@ -43,7 +43,7 @@ Public Class cls_menuitem_balancer
             If v_enddate <> Value Then
                 v_enddate = Value
                 If Results IsNot Nothing AndAlso Results.Count > 0 Then Results.Clear()
-                NotifyPropertyChanged("End_Date")
+                NotifyPropertyChanged(NameOf(End_date))
             End If
         End Set
     End Property
