@@ -285,6 +285,7 @@ Public Class cls_stacktransactiondefinition
 
         v_preset_date = Date.Now
         __stacktransactions = New ObservableCollection(Of transactions_stack)
+        StackTransactions = New ListCollectionView(CType(__stacktransactions, IList))
         preset_date = set_date
         preset_typ_id = set_typ
         preset_konto_id = set_konto
