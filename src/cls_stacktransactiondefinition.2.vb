@@ -18,12 +18,12 @@ Public Class cls_stacktransactiondefinition : Inherits model_base
 
     ''' <summary>
     ''' Calling New() with no arguments picks the parameterless constructor. With this one, an
-    ''' omitted set_date arrives as Date.MinValue and replaces the Date.Now default. Ids of 0 mean
+    ''' omitted set_date arrives as Date.MinValue and keeps the Date.Now default. Ids of 0 mean
     ''' no preset.
     ''' </summary>
     Public Sub New(Optional set_date As Date = Nothing, Optional set_typ As Integer = 0, Optional set_konto As Integer = 0, Optional set_status As Integer = 0, Optional set_receiver As Integer = 0, Optional set_person As Integer = 0, Optional set_category As Integer = 0, Optional set_tag As Integer = 0)
 
-        Me.preset_date = set_date
+        If set_date <> Date.MinValue Then Me.preset_date = set_date
         Me.preset_typ_id = set_typ
         Me.preset_konto_id = set_konto
         Me.preset_status_id = set_status
