@@ -95,11 +95,8 @@ Public Class cls_statusamount
 #Region "SpecAccountAmount"
     Public ReadOnly Property SpecAccountAmount As Decimal
         Get
-            ' Either value being 0 yields 0 rather than the other value. For example, 150 and 0
-            ' give 0, while 150 and 1000 give 1150.
-            If StatusValue = 0 OrElse AccountStartValue = 0 Then
-                Return 0
-            End If
+            ' Either value being 0 yields the other value. For example, 150 and 0
+            ' give 150, while 150 and 1000 give 1150.
             Return StatusValue + AccountStartValue
         End Get
     End Property
