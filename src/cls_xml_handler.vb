@@ -70,6 +70,9 @@ Public Class cls_xml_handler
         Return e_status.ok
 
 L0:
+        On Error GoTo -1
+        On Error Resume Next
+        If v_xml IsNot Nothing Then v_xml.Close()
         Return e_status.nok
 
     End Function
