@@ -146,7 +146,7 @@ Partial Public Class folder_v01
         If Not nv_folder_2_aktiv_kontos Is Nothing Then
             ' Moves the current item one forward, or one back when it is already at the last item.
             If Not nv_folder_2_aktiv_kontos.MoveCurrentToNext Then nv_folder_2_aktiv_kontos.MoveCurrentToPrevious()
-            If nv_folder_2_aktiv_kontos.IsAddingNew = False Or nv_folder_2_aktiv_kontos.IsEditingItem Then
+            If nv_folder_2_aktiv_kontos.IsAddingNew = False AndAlso Not nv_folder_2_aktiv_kontos.IsEditingItem Then
                 ' Reassigning Filter makes the view run ObjAktiv again over all accounts, so
                 ' accounts whose aktiv changed appear or disappear.
                 nv_folder_2_aktiv_kontos.Filter = AddressOf Filters.ObjAktiv
