@@ -160,7 +160,7 @@ Public Class folder_v01
             End If
 
             ' Setting Filter again, even to the same method, re-runs it over all accounts.
-            If nv_folder_2_aktiv_kontos.IsAddingNew = False Or nv_folder_2_aktiv_kontos.IsEditingItem = True Then
+            If nv_folder_2_aktiv_kontos.IsAddingNew = False AndAlso nv_folder_2_aktiv_kontos.IsEditingItem = False Then
                 nv_folder_2_aktiv_kontos.Filter = AddressOf Filters.ObjAktiv
             End If
         End If
@@ -176,11 +176,11 @@ Public Class folder_v01
     Public Sub New()
         ' Must come first, because the view's filter delegate binds to this instance.
         Filters = New Global.HHHB3.HHHB3.Filters.all_filters
-        _Collections = New System.Collections.Specialized.INotifyCollectionChanged() {nv_folder_2_konto, nv_folder_2_aktiv_kontos}
         ' The view wraps the collection itself, so added or removed accounts show up in it.
         Dim tmp_view As New ListCollectionView(nv_folder_2_konto)
         tmp_view.Filter = AddressOf Filters.ObjAktiv
         Me.nv_folder_2_aktiv_kontos = tmp_view
+        _Collections = New System.Collections.Specialized.INotifyCollectionChanged() {nv_folder_2_konto, nv_folder_2_aktiv_kontos}
     End Sub
 #End Region
 
