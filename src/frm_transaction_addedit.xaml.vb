@@ -20,6 +20,7 @@ Public Class frm_transaction_addedit
             If vm Is Nothing Then
                 cls_logger.v_logger.Error("dg_tags in frm_transaction_addedit could not retrieve Mainmodel")
                 e.Handled = True
+                Return
             End If
             vm.cmdTransactionTagDelete.Execute(Me.dg_tags.SelectedItem)
         End If
