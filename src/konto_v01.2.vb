@@ -441,19 +441,19 @@ Partial Public Class konto_v01
                 Select Case e.Action
                     Case NotifyCollectionChangedAction.Add
                         Dim item = TryCast(e.NewItems(0), transactions_v01)
-                        If item IsNot Nothing Then
+                        If e.NewStartingIndex <= nv_kto_2_trans.Count Then
                             nv_kto_2_trans.Insert(e.NewStartingIndex, item)
                         Else
                             Dim item2 = DirectCast(e.NewItems(0), transactions_v01)
-                            nv_kto_2_trans_transfer.Insert(e.NewStartingIndex + nv_kto_2_trans.Count, item2)
+                            nv_kto_2_trans_transfer.Insert(e.NewStartingIndex - nv_kto_2_trans.Count, item2)
                         End If
 
                     Case NotifyCollectionChangedAction.Remove
                         Dim item = TryCast(e.OldItems(0), transactions_v01)
-                        If item IsNot Nothing Then
+                        If e.OldStartingIndex < nv_kto_2_trans.Count Then
                             nv_kto_2_trans.RemoveAt(e.OldStartingIndex)
                         Else
-                            nv_kto_2_trans_transfer.RemoveAt(e.OldStartingIndex + nv_kto_2_trans.Count)
+                            nv_kto_2_trans_transfer.RemoveAt(e.OldStartingIndex - nv_kto_2_trans.Count)
                         End If
 
                     Case NotifyCollectionChangedAction.Reset
@@ -481,7 +481,7 @@ Partial Public Class konto_v01
 
                     Case NotifyCollectionChangedAction.Reset
                         ' Clear all the items of the sender collection from MixedChildren 
-                        For i As Integer = If(sender Is nv_kto_2_trans, nv_kto_2_trans.Count, MixedChildren.Count) - 1 To off Step -1
+                        For i As Integer = If(sender Is nv_kto_2_trans, MixedChildren.Count - nv_kto_2_trans_transfer.Count, MixedChildren.Count) - 1 To off Step -1
                             Me.MixedChildren.RemoveAt(i)
                         Next
 
@@ -512,7 +512,7 @@ Partial Public Class konto_v01
         End Get
         Set(value As IList(Of transactions_v01))
             Me.m_SelectedObject = value
-            NotifyPropertyChanged(NameOf(SelectedObject) & "()")
+            NotifyPropertyChanged(NameOf(SelectedObject))
         End Set
     End Property
     <NotMapped()>
@@ -633,7 +633,7 @@ Partial Public Class konto_v01
         Set(ByVal value As cls_filter_extended)
             If v_filter_ext_definition IsNot value Then
                 v_filter_ext_definition = value
-                NotifyPropertyChanged("v_filter_ext_definition")
+                NotifyPropertyChanged(NameOf(filter_ext_definition))
             End If
         End Set
     End Property
@@ -728,7 +728,7 @@ Partial Public Class konto_v01
     Public ReadOnly Property bezeichnung_gal As String
         Get
             ' Shortened to the first 10 characters for the gallery view.
-            If bezeichnung.Length > 10 Then
+            If bezeichnung IsNot Nothing AndAlso bezeichnung.Length > 10 Then
                 Return bezeichnung.Substring(0, 10)
             Else
                 Return bezeichnung
