@@ -186,7 +186,7 @@ Public Class message_v01
             ' Uses the first merged dictionary whose source contains "Icons_", so the order of
             ' MergedDictionaries decides which one wins.
             For Each ri As ResourceDictionary In Application.Current.Resources.MergedDictionaries
-                If ri.Source.ToString.Contains("Icons_") Then
+                If ri.Source IsNot Nothing AndAlso ri.Source.ToString.Contains("Icons_") Then
                     rd_icon = ri
                     Exit For
                 End If
