@@ -86,7 +86,7 @@ Module mod_help
         If v_dialog.ShowDialog().Value = True Then
 
             Dim v_filename As String = v_dialog.FileName
-            Using fs As New IO.FileStream(v_filename, IO.FileMode.Open)
+            Using fs As New IO.FileStream(v_filename, IO.FileMode.Open, IO.FileAccess.Read)
                 ' VB array bounds are upper indexes, so a file of 100 bytes gives v_ret(99), which
                 ' holds 100 elements.
                 Dim v_ret(CInt(fs.Length - 1)) As Byte
