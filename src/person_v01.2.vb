@@ -15,7 +15,7 @@ Public Class person_v01
 
 
     ''' <summary>
-    ''' Only the column name "name" is checked, and the check tests bezeichnung. Every other column
+    ''' Only the column name "bezeichnung" is checked, and the check tests bezeichnung. Every other column
     ''' returns an empty string. hasErrors is overwritten on each call, so it reflects only the
     ''' column queried last.
     ''' </summary>
@@ -23,7 +23,7 @@ Public Class person_v01
         Get
             Dim result As String = String.Empty
             Select Case columnName
-                Case "name"
+                Case "bezeichnung"
                     If String.IsNullOrEmpty(bezeichnung) Then
                         result = "Name darf nicht leer sein"
                     End If
@@ -235,14 +235,16 @@ Public Class person_v01
     Public Function totamount_timespan_caluclator(v_begin As Date, v_end As Date, v_selected_multiplier As Int16) As Decimal
         ' An unset Date equals Nothing, which is the minimum date. In a Decimal function, Return
         ' Nothing returns 0.
-        If v_begin = Nothing Then Return Nothing
-        If v_end = Nothing Then Return Nothing
-        If nv_person_trans Is Nothing OrElse nv_person_trans.Count = 0 Then Return Nothing
+        If v_begin = Nothing OrElse v_end = Nothing OrElse nv_person_trans Is Nothing OrElse nv_person_trans.Count = 0 Then
+            v_totamount_timespan = 0
+            NotifyPropertyChanged("totamount_timespan")
+            Return Nothing
+        End If
         ' Both bounds are inclusive, and only transactions whose type multiplier equals
         ' v_selected_multiplier count. If nothing matches, the sum is 0.
         Dim sum = (From x In nv_person_trans Where x.datum >= v_begin AndAlso x.datum <= v_end AndAlso x.nv_transtyp_trans_back.multiplier = v_selected_multiplier Select x.real_totamount).Sum()
-        ' Only this function updates totamount_timespan. The early returns above leave the
-        ' previous sum in place.
+        ' Only this function updates totamount_timespan. The early return above resets it
+        ' to 0.
         v_totamount_timespan = sum
         NotifyPropertyChanged("totamount_timespan")
         Return sum
@@ -276,7 +278,7 @@ Public Class person_v01
         Get
             ' Shortens the name to its first 10 characters, e.g. "Haushaltskasse" becomes
             ' "Haushaltsk".
-            If bezeichnung.Length > 10 Then
+            If bezeichnung IsNot Nothing AndAlso bezeichnung.Length > 10 Then
                 Return bezeichnung.Substring(0, 10)
             Else
                 Return bezeichnung
