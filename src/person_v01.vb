@@ -75,6 +75,8 @@ Public Class person_v01 : Inherits model_base
             If Me.v_color_use <> value Then
                 v_color_use = value
                 NotifyPropertyChanged()
+                NotifyPropertyChanged("color")
+                NotifyPropertyChanged("solid_color")
             End If
         End Set
     End Property
@@ -222,12 +224,13 @@ Public Class person_v01 : Inherits model_base
     End Sub
 
     Public Sub New(v_person As person_v01)
-        ' The collections are shared by reference, not copied. predefined and color_use are not
+        ' The collections are shared by reference, not copied. predefined is not
         ' copied. color takes the getter result, so with color_use False the theme colour becomes
         ' the stored value.
         Dim true_person As person_v01 = v_person
 
         Me.aktiv = true_person.aktiv
+        Me.color_use = true_person.color_use
         Me.color = true_person.color
         Me.bezeichnung = true_person.bezeichnung
         Me.nv_person_2_transtemp = true_person.nv_person_2_transtemp
