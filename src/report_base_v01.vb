@@ -112,6 +112,16 @@ Public Class report_base_v01
             If v_type = value Then Exit Property
             v_type = value
             NotifyPropertyChanged("type")
+            NotifyPropertyChanged("has_amount")
+            NotifyPropertyChanged("has_positive")
+            NotifyPropertyChanged("has_konto_selection")
+            NotifyPropertyChanged("has_folder_selection")
+            NotifyPropertyChanged("has_category_selection")
+            NotifyPropertyChanged("has_period_selections")
+            NotifyPropertyChanged("has_period_selections_invert")
+            NotifyPropertyChanged("has_receiver_selection")
+            NotifyPropertyChanged("has_person_selection")
+            NotifyPropertyChanged("has_capital_selection")
         End Set
     End Property
     Private v_type As String
@@ -530,13 +540,12 @@ Public Class report_base_v01
                     Return v_Result
             End Select
 
-            If String.IsNullOrEmpty(v_Result) Then
+            If Not String.IsNullOrEmpty(rep_bezeichnung) AndAlso Not String.IsNullOrEmpty(type) Then
                 v_haserrors = False
             Else
                 v_haserrors = True
             End If
-            ' v_haserrors reflects only the column validated last. A valid rep_bezeichnung clears
-            ' a flag that an empty type has set.
+            ' v_haserrors reflects both validated columns, whichever of them was checked last.
             NotifyPropertyChanged("hasErrors")
             Return v_Result
         End Get
