@@ -39,8 +39,8 @@ Partial Public Class savingtargets_v01
                 Case Else
                     Return ret
             End Select
-            ' hasErrors reflects only the column checked last, not the whole object.
-            If String.IsNullOrEmpty(ret) Then
+            ' hasErrors reflects every checked column of the whole object, not only this one.
+            If String.IsNullOrEmpty(ret) AndAlso kto_id <> 0 AndAlso scope <> 0 AndAlso target_value <> 0 AndAlso Not String.IsNullOrEmpty(bezeichnung) Then
                 v_haserrors = False
             Else
                 v_haserrors = True
@@ -156,12 +156,12 @@ Partial Public Class savingtargets_v01
             Return v_track_income
         End Get
         Set(value As Boolean)
-            ' Switching track_income does not re-sign the stored target amount. The new sign is
-            ' applied only on the next set of target_value.
+            ' Switching track_income re-signs the stored target amount by setting target_value
+            ' again with the new sign rule.
             If Not v_track_income = value Then
                 v_track_income = value
                 NotifyPropertyChanged("track_income")
-                NotifyPropertyChanged("target_value")
+                target_value = v_target_value
             End If
         End Set
     End Property
