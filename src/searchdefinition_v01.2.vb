@@ -23,7 +23,7 @@ Public Class searchdefinition_v01
         Get
 
             ' Only search_bezeichnung is checked, and the default "Neue Suche" passes. hasErrors
-            ' reflects only the column queried last.
+            ' stays set while the name is empty, whichever column is queried.
             Dim result As String = String.Empty
             Select Case columnName
                 Case "search_bezeichnung"
@@ -34,7 +34,7 @@ Public Class searchdefinition_v01
             End Select
 
 
-            If String.IsNullOrEmpty(result) Then
+            If String.IsNullOrEmpty(result) AndAlso Not String.IsNullOrEmpty(search_bezeichnung) Then
                 v_haserrors = False
             Else
                 v_haserrors = True
@@ -766,7 +766,7 @@ Public Class searchdefinition_v01
         Get
             ' Cut to 10 characters. The default "Neue Suche" is exactly 10 characters and is
             ' returned whole.
-            If search_bezeichnung.Length > 10 Then
+            If search_bezeichnung IsNot Nothing AndAlso search_bezeichnung.Length > 10 Then
                 Return search_bezeichnung.Substring(0, 10)
             Else
                 Return search_bezeichnung
