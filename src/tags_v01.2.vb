@@ -28,9 +28,8 @@ Public Class tags_v01
                     If String.IsNullOrEmpty(bezeichnung) Then result = "Bezeichnung darf nicht leer sein"
             End Select
 
-            ' The flag only reflects the column checked last. Checking any column other than an
-            ' empty bezeichnung resets it to False.
-            If String.IsNullOrEmpty(result) Then
+            ' The flag reflects the current bezeichnung, whichever column is checked.
+            If Not String.IsNullOrEmpty(bezeichnung) Then
                 v_haserrors = False
             Else
                 v_haserrors = True
