@@ -74,6 +74,8 @@ Public Class tags_v01
             If v_color_use <> value Then
                 v_color_use = value
                 NotifyPropertyChanged(NameOf(color_use))
+                NotifyPropertyChanged(NameOf(color))
+                NotifyPropertyChanged(NameOf(solid_color))
             End If
         End Set
     End Property
