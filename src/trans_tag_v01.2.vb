@@ -4,7 +4,7 @@ Imports System.ComponentModel.DataAnnotations.Schema
 ''' <summary>
 ''' Join row linking one tag (tagid) to one transaction (transaction_id).
 ''' </summary>
-Public Class trans_tag_v01
+Partial Public Class trans_tag_v01
     Inherits model_base
 
 #Region "Properties"
