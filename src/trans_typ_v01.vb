@@ -163,8 +163,8 @@ Public Class trans_typ_v01
     End Property
 
     ''' <summary>
-    ''' Only bezeichnung is validated. v_haserrors is overwritten on every call, so hasErrors
-    ''' reflects the last column queried.
+    ''' Only bezeichnung is validated. v_haserrors is recomputed from bezeichnung on every call, so
+    ''' hasErrors reflects the whole object, whichever column is queried.
     ''' </summary>
     Default Public Overrides ReadOnly Property ErrorItem(columnName As String) As String
         Get
@@ -175,11 +175,7 @@ Public Class trans_typ_v01
                         result = "Bezeichnung darf nicht leer sein"
                     End If
             End Select
-            If String.IsNullOrEmpty(result) Then
-                Me.v_haserrors = False
-            Else
-                Me.v_haserrors = True
-            End If
+            Me.v_haserrors = String.IsNullOrEmpty(bezeichnung)
             NotifyPropertyChanged("hasErrors")
             Return result
         End Get
