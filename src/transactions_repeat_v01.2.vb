@@ -58,17 +58,19 @@ Public Class transactions_repeat_v01
 
             End Select
 
-            ' v_haserrors reflects only the column checked last, not the whole record. A valid
-            ' column checked after a failing one resets it to False.
+            ' v_haserrors stays True while any checked column still fails its validation.
             If String.IsNullOrEmpty(result) Then
-                v_haserrors = False
+                v_column_errors.Remove(columnName)
+                v_haserrors = v_column_errors.Count > 0
             Else
+                v_column_errors.Add(columnName)
                 v_haserrors = True
             End If
             NotifyPropertyChanged("hasErrors")
             Return result
         End Get
     End Property
+    Private v_column_errors As New System.Collections.Generic.HashSet(Of String)
 
     <Key()>
     Public Property trans_rep_id As Integer
@@ -457,6 +459,7 @@ Public Class transactions_repeat_v01
     Public ReadOnly Property neutral_state_totamount As Decimal
         Get
             ''in this Function the neutral amount gets a sign corresponding to the Transtype defined in the booking
+            If transtyp Is Nothing Then Return 0
             Select Case transtyp.multiplier
                 Case 1
                     Return neutral_totamount
