@@ -272,7 +272,7 @@ Public Class transactions_repeat_v01
 
             ' While the stored value is empty, every set assigns and raises the change, even when
             ' the new value is empty as well.
-            If v_transstatus_id <> value Or v_transstatus_id Is Nothing Then
+            If Not Nullable.Equals(v_transstatus_id, value) Or v_transstatus_id Is Nothing Then
                 If value = Nothing Then
                     v_transstatus_id = Nothing
                 Else
@@ -295,7 +295,7 @@ Public Class transactions_repeat_v01
         End Get
         Set(ByVal value? As Integer)
 
-            If v_receiver_id <> value Or v_receiver_id Is Nothing Then
+            If Not Nullable.Equals(v_receiver_id, value) Or v_receiver_id Is Nothing Then
                 If value = Nothing Then
                     v_receiver_id = Nothing
                 Else
@@ -318,7 +318,7 @@ Public Class transactions_repeat_v01
         End Get
         Set(ByVal value? As Integer)
 
-            If v_person_id <> value Or v_person_id Is Nothing Then
+            If Not Nullable.Equals(v_person_id, value) Or v_person_id Is Nothing Then
                 If value = Nothing Then
                     v_person_id = Nothing
                 Else
