@@ -56,7 +56,7 @@ Public Class transactions_stack
   Private v_cont_amount As Decimal = 0
 
   <Required>
-  <Range(0, Integer.MaxValue, ErrorMessage:="Kategorie muss angegeben sein")>
+  <Range(1, Integer.MaxValue, ErrorMessage:="Kategorie muss angegeben sein")>
   Public Property cont_category_id As Integer
     Get
       Return Me.v_cont_category_id
