@@ -135,7 +135,7 @@ Partial Public Class transactions_v01
             Return v_transstatus_id
         End Get
         Set(value As Integer?)
-            If v_transstatus_id <> value Or v_transstatus_id Is Nothing Then
+            If Not Nullable.Equals(v_transstatus_id, value) Or v_transstatus_id Is Nothing Then
                 ' A status id of 0 is stored as Nothing, so no foreign key pointing at row 0 is
                 ' kept.
                 If value = 0 Then
@@ -152,7 +152,7 @@ Partial Public Class transactions_v01
             Return v_receiver_id
         End Get
         Set(value As Integer?)
-            If v_receiver_id <> value Or v_receiver_id Is Nothing Then
+            If Not Nullable.Equals(v_receiver_id, value) Or v_receiver_id Is Nothing Then
                 ' A payee id of 0 is stored as Nothing, as with the status.
                 If value = 0 Then
                     v_receiver_id = Nothing
@@ -168,7 +168,7 @@ Partial Public Class transactions_v01
             Return v_person_id
         End Get
         Set(value As Integer?)
-            If v_person_id <> value Or v_person_id Is Nothing Then
+            If Not Nullable.Equals(v_person_id, value) Or v_person_id Is Nothing Then
                 ' A person id of 0 is stored as Nothing, as with the status.
                 If value = 0 Then
                     v_person_id = Nothing
@@ -339,7 +339,7 @@ Partial Public Class transactions_v01
             ' The target account has its own rule. Every other column falls back to the
             ' data-annotation check.
             If columnName = "to_konto_id" Then
-                If transtyp_id <> 0 Or transtyp_id = 3 Then
+                If transtyp_id = 3 Then
                     If to_konto_id Is Nothing Then
                         ' ValidStatus is re-notified on every lookup, so bound status indicators
                         ' refresh after each validation pass.
