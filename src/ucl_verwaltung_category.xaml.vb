@@ -7,6 +7,7 @@ Imports System.Windows.Controls.Primitives
 Imports System.Windows.Data
 Imports System.Windows.Input
 Public Class ucl_verwaltung_category
+    Private b_deleteConfirmed As Boolean = False
 
     Private Sub dataGrid_RowEditEnding(sender As Object, e As DataGridRowEditEndingEventArgs)
         ' ItemsSource must itself be a ListCollectionView; any other collection makes this cast
@@ -34,7 +35,10 @@ Public Class ucl_verwaltung_category
 
     Private Async Sub dataGrid_PreviewExecuted(sender As Object, e As ExecutedRoutedEventArgs)
         Debug.Print($"in ucl_verwaltungs_category.dataGrid_PreviewExecue")
-        If e.Command Is DataGrid.DeleteCommand Then
+        If e.Command Is DataGrid.DeleteCommand AndAlso Not b_deleteConfirmed Then
+            ' The grid deletes as soon as this handler yields at its first Await, so the command
+            ' is stopped here; after Ja it is run again below and the grid deletes the rows itself.
+            e.Handled = True
             Dim def = DirectCast(sender, DataGrid)
             Dim sb = New StringBuilder
             sb.AppendLine("Wollen Sie folgende Elemente löschen?")
@@ -55,18 +59,22 @@ Public Class ucl_verwaltung_category
             Dim mw = CType(Application.Current.MainWindow, MetroWindow)
             If fehler Then
                 If mw IsNot Nothing Then
-                    Await DialogManager.ShowMessageAsync(mw, "Fehler", "Eine oder mehrere Kategorien können nicht gelöscht werden")
+                    Await DialogManager.ShowMessageAsync(mw, "Fehler", sbFehler.ToString)
                 End If
-                e.Handled = True
             Else
                 Dim mySettings As New MetroDialogSettings() With {
                     .AffirmativeButtonText = "Ja",
                     .NegativeButtonText = "Nein"
                 }
                 Dim ok = Await DialogManager.ShowMessageAsync(mw, "Frage", sb.ToString, MessageDialogStyle.AffirmativeAndNegative, mySettings)
-                ' Only Nein marks the command handled; Ja lets the grid delete the rows.
-                If ok = MessageDialogResult.Negative Then
-                    e.Handled = True
+                ' Only Ja runs the delete command again, and the grid deletes the rows.
+                If ok = MessageDialogResult.Affirmative Then
+                    b_deleteConfirmed = True
+                    Try
+                        DataGrid.DeleteCommand.Execute(Nothing, def)
+                    Finally
+                        b_deleteConfirmed = False
+                    End Try
                 End If
             End If
 
