@@ -2,8 +2,13 @@ Imports System.Data.Entity
 Imports helperDb_v02
 
 Public Class ucl_verwaltung_status
+    Private b_deleteConfirmed As Boolean = False
+
     Private Async Sub DataGrid_PreviewExecuted(sender As Object, e As ExecutedRoutedEventArgs)
-        If e.Command Is DataGrid.DeleteCommand Then
+        If e.Command Is DataGrid.DeleteCommand AndAlso Not b_deleteConfirmed Then
+            ' The grid deletes as soon as this handler yields at its first Await, so the command
+            ' is stopped here; after Ja it is run again below and the grid deletes the rows itself.
+            e.Handled = True
             Dim dg As DataGrid = sender
             Dim sb_finddelete As New Text.StringBuilder
             sb_finddelete.AppendLine("Wollen Sie folgende Elemente löschen?")
@@ -30,15 +35,18 @@ Public Class ucl_verwaltung_status
             ' The yes/no question appears only when no selected status is blocked.
             If b_notPossible Then
                 Await MahApps.Metro.Controls.Dialogs.DialogManager.ShowMessageAsync(main, "Fehler", sb_notPossible.ToString)
-                e.Handled = True
             Else
                 Dim sett As New MahApps.Metro.Controls.Dialogs.MetroDialogSettings
                 sett.AffirmativeButtonText = "Ja"
                 sett.NegativeButtonText = "Nein"
                 Dim result = Await MahApps.Metro.Controls.Dialogs.DialogManager.ShowMessageAsync(main, "Frage", sb_finddelete.ToString, MahApps.Metro.Controls.Dialogs.MessageDialogStyle.AffirmativeAndNegative, sett)
-                If result = MahApps.Metro.Controls.Dialogs.MessageDialogResult.Negative Then
-                    e.Handled = True
-                    Return
+                If result = MahApps.Metro.Controls.Dialogs.MessageDialogResult.Affirmative Then
+                    b_deleteConfirmed = True
+                    Try
+                        DataGrid.DeleteCommand.Execute(Nothing, dg)
+                    Finally
+                        b_deleteConfirmed = False
+                    End Try
                 End If
             End If
 
