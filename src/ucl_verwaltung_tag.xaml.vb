@@ -5,9 +5,14 @@ Imports System.Windows.Controls.Primitives
 Imports System.Windows.Input
 Imports MahApps.Metro.Controls.Dialogs
 Public Class ucl_verwaltung_tag
+    Private b_deleteConfirmed As Boolean = False
+
     Private Async Sub DataGrid_PreviewExecuted(sender As Object, e As ExecutedRoutedEventArgs)
         Debug.Print($"in ucl_verwaltung_account.dataGrid_PreviewExecue")
-        If e.Command Is DataGrid.DeleteCommand Then
+        If e.Command Is DataGrid.DeleteCommand AndAlso Not b_deleteConfirmed Then
+            ' The grid deletes as soon as this handler yields at its first Await, so the command
+            ' is stopped here; after Ja it is run again below and the grid deletes the rows itself.
+            e.Handled = True
             Dim def = DirectCast(sender, DataGrid)
             Dim sb = New StringBuilder
             sb.AppendLine("Wollen Sie folgende Elemente löschen?")
@@ -26,7 +31,6 @@ Public Class ucl_verwaltung_tag
             If fehler Then
                 ' The error lists every linked tag name collected above.
                 Await DialogManager.ShowMessageAsync(mw, "Fehler", sbFehler.ToString())
-                e.Handled = True
             Else
                 Dim mySettings As New MetroDialogSettings() With {
                     .AffirmativeButtonText = "Ja",
@@ -34,9 +38,14 @@ Public Class ucl_verwaltung_tag
                 }
                 ' Reached only when no selected tag is linked; the question lists all of them.
                 Dim ok = Await DialogManager.ShowMessageAsync(mw, "Frage", sb.ToString, MessageDialogStyle.AffirmativeAndNegative, mySettings)
-                ' Only Nein marks the command handled; Ja lets the grid delete the rows.
-                If ok = MessageDialogResult.Negative Then
-                    e.Handled = True
+                ' Only Ja runs the delete command again, and the grid deletes the rows.
+                If ok = MessageDialogResult.Affirmative Then
+                    b_deleteConfirmed = True
+                    Try
+                        DataGrid.DeleteCommand.Execute(Nothing, def)
+                    Finally
+                        b_deleteConfirmed = False
+                    End Try
                 End If
             End If
 
