@@ -732,7 +732,7 @@ Public Class report_base_v01
         Set(ByVal value As Boolean)
             If Me._isclosed <> value Then
                 Me._isclosed = value
-                NotifyPropertyChanged("isClosed")
+                NotifyPropertyChanged("IsClosed")
             End If
         End Set
     End Property

@@ -336,7 +336,7 @@ Public Class bookjournal_v01
         Set(value As Boolean)
             If _isclosed <> value Then
                 _isclosed = value
-                NotifyPropertyChanged("isClosed")
+                NotifyPropertyChanged("IsClosed")
             End If
         End Set
     End Property
@@ -356,8 +356,8 @@ Public Class bookjournal_v01
     Private _CanClose As Boolean = True
     Public Sub Close()
         IsClosed = True
-        ' The setter raises its event under "isClosed". This line raises it under the property's
-        ' own name as well, even when IsClosed was already True.
+        ' The setter raises IsClosed on a change, and this line raises it once more, even when
+        ' IsClosed was already True.
         NotifyPropertyChanged("IsClosed")
     End Sub
 

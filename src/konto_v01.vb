@@ -847,7 +847,7 @@ Public Class konto_v01
         Set(ByVal value As Boolean)
             If _isclosed <> value Then
                 _isclosed = value
-                NotifyPropertyChanged("isClosed")
+                NotifyPropertyChanged("IsClosed")
             End If
         End Set
     End Property
