@@ -822,9 +822,8 @@ Public Class konto_v01
 
     Public ReadOnly Property bezeichnung_gal As String
         Get
-            ' Cuts to the first 10 characters, so "Haushaltskonto" becomes "Haushaltsk". The value
-            ' must not be Nothing here.
-            If bezeichnung.Length > 10 Then
+            ' Cuts to the first 10 characters, so "Haushaltskonto" becomes "Haushaltsk".
+            If bezeichnung IsNot Nothing AndAlso bezeichnung.Length > 10 Then
                 Return bezeichnung.Substring(0, 10)
             Else
                 Return bezeichnung

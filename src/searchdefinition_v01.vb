@@ -732,9 +732,8 @@ Public Class searchdefinition_v01
 
     Public ReadOnly Property search_bezeichnung_gal As String
         Get
-            ' Keeps at most the first 10 characters, e.g. "Lebensmittel" becomes "Lebensmitt". It
-            ' expects search_bezeichnung to be set, which the default "Neue Suche" provides.
-            If search_bezeichnung.Length > 10 Then Return search_bezeichnung.Substring(0, 10)
+            ' Keeps at most the first 10 characters, e.g. "Lebensmittel" becomes "Lebensmitt".
+            If search_bezeichnung IsNot Nothing AndAlso search_bezeichnung.Length > 10 Then Return search_bezeichnung.Substring(0, 10)
             Return search_bezeichnung
         End Get
     End Property

@@ -544,10 +544,8 @@ Public Class transactions_template_v01
 
     Public ReadOnly Property bezeichnung_gal() As String
         Get
-            ' bezeichnung must not be Nothing here. Required only reports the error and does not
-            ' stop the value from being Nothing. Longer names are cut to 10 characters with no
-            ' ellipsis.
-            If bezeichnung.Length > 10 Then
+            ' Longer names are cut to 10 characters with no ellipsis.
+            If bezeichnung IsNot Nothing AndAlso bezeichnung.Length > 10 Then
                 Return bezeichnung.Substring(0, 10)
             Else
                 Return bezeichnung
