@@ -195,7 +195,7 @@ Public Class message_v01
             ' lookups go to the empty dictionary, which returns Nothing for each key, so no icon
             ' is shown.
             For Each m_res In Application.Current.Resources.MergedDictionaries
-                If m_res.Source.ToString.Contains("Icons_") Then
+                If m_res.Source IsNot Nothing AndAlso m_res.Source.ToString.Contains("Icons_") Then
                     m_iconres = m_res
                     Exit For
                 End If

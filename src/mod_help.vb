@@ -162,7 +162,7 @@ Module mod_help
         'dict suchen
         For Each dict As ResourceDictionary In Application.Current.Resources.MergedDictionaries
             ' The first merged dictionary whose source contains "Icons_" is used.
-            If dict.Source.ToString.Contains("Icons_") Then
+            If dict.Source IsNot Nothing AndAlso dict.Source.ToString.Contains("Icons_") Then
                 v_resourcedict = dict
                 Exit For
             End If

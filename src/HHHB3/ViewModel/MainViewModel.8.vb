@@ -512,7 +512,7 @@ Namespace HHHB3.ViewModel
 			' The first merged dictionary whose source contains "Icons_" is taken as the live icon
 			' set. If none matches, imageset_current stays Nothing.
 			For Each rd As ResourceDictionary In Application.Current.Resources.MergedDictionaries
-				If rd.Source.ToString.Contains("Icons_") = True Then
+				If rd.Source IsNot Nothing AndAlso rd.Source.ToString.Contains("Icons_") = True Then
 					Me.imageset_current = rd
 					Exit For
 				End If
