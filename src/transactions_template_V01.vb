@@ -218,7 +218,7 @@ Public Class transactions_template_v01
         Set(value As Integer?)
             ' While the stored id is Nothing, every assignment passes this check and raises a
             ' notification, even when the new value is also Nothing.
-            If v_transstatus_id <> value OrElse v_transstatus_id Is Nothing Then
+            If Not Nullable.Equals(v_transstatus_id, value) OrElse v_transstatus_id Is Nothing Then
                 ' An id of 0 is stored as Nothing, so an unselected lookup leaves the optional
                 ' foreign key empty instead of pointing at row 0.
                 If value = 0 Then
@@ -239,7 +239,7 @@ Public Class transactions_template_v01
             Return v_receiver_id
         End Get
         Set(value As Integer?)
-            If v_receiver_id <> value OrElse v_receiver_id Is Nothing Then
+            If Not Nullable.Equals(v_receiver_id, value) OrElse v_receiver_id Is Nothing Then
                 ' Same rule as transstatus_id: 0 is stored as Nothing.
                 If value = 0 Then
                     v_receiver_id = Nothing
@@ -259,7 +259,7 @@ Public Class transactions_template_v01
             Return v_person_id
         End Get
         Set(value As Integer?)
-            If v_person_id <> value OrElse v_person_id Is Nothing Then
+            If Not Nullable.Equals(v_person_id, value) OrElse v_person_id Is Nothing Then
                 ' Same rule as transstatus_id: 0 is stored as Nothing.
                 If value = 0 Then
                     v_person_id = Nothing
