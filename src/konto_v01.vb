@@ -508,29 +508,29 @@ Public Class konto_v01
                     Case NotifyCollectionChangedAction.Add
                         'Fill both in collections because it's an item of Trans or Transfer
                         Dim _newTrans As transactions_v01 = TryCast(e.NewItems(0), transactions_v01)
-                        If _newTrans IsNot Nothing Then
+                        If e.NewStartingIndex <= nv_kto_2_trans.Count Then
                             nv_kto_2_trans.Insert(e.NewStartingIndex, _newTrans)
                         Else
                             Dim _newTransfer = DirectCast(e.NewItems(0), transactions_v01)
-                            nv_kto_2_trans_transfer.Insert(e.NewStartingIndex + nv_kto_2_trans.Count, _newTransfer)
+                            nv_kto_2_trans_transfer.Insert(e.NewStartingIndex - nv_kto_2_trans.Count, _newTransfer)
                         End If
 
                     Case NotifyCollectionChangedAction.Remove
-                        'Remove from both in collections depending on correct type
-                        If TypeOf e.OldItems(0) Is transactions_v01 Then
+                        'Remove from both in collections depending on the index
+                        If e.OldStartingIndex < nv_kto_2_trans.Count Then
                             nv_kto_2_trans.RemoveAt(e.OldStartingIndex)
                         Else
-                            nv_kto_2_trans_transfer.RemoveAt(e.OldStartingIndex + nv_kto_2_trans.Count)
+                            nv_kto_2_trans_transfer.RemoveAt(e.OldStartingIndex - nv_kto_2_trans.Count)
                         End If
                     Case NotifyCollectionChangedAction.Reset
                         Throw New NotImplementedException
                     Case NotifyCollectionChangedAction.Replace
                         Dim _newTrans As transactions_v01 = TryCast(e.NewItems(0), transactions_v01)
-                        If _newTrans IsNot Nothing Then
+                        If e.NewStartingIndex < nv_kto_2_trans.Count Then
                             nv_kto_2_trans(e.NewStartingIndex) = _newTrans
                         Else
                             Dim _newTransfer = DirectCast(e.NewItems(0), transactions_v01)
-                            nv_kto_2_trans_transfer(e.NewStartingIndex + nv_kto_2_trans.Count) = _newTransfer
+                            nv_kto_2_trans_transfer(e.NewStartingIndex - nv_kto_2_trans.Count) = _newTransfer
                         End If
                 End Select
             Else
@@ -543,7 +543,7 @@ Public Class konto_v01
                     Case NotifyCollectionChangedAction.Remove
                         MixedChildren.RemoveAt(e.OldStartingIndex + _offset)
                     Case NotifyCollectionChangedAction.Reset
-                        Dim _first As Integer = If(sender Is nv_kto_2_trans, nv_kto_2_trans.Count, MixedChildren.Count)
+                        Dim _first As Integer = If(sender Is nv_kto_2_trans, MixedChildren.Count - nv_kto_2_trans_transfer.Count, MixedChildren.Count)
                         ' Removes the old block of this list from the highest index down, so the
                         ' lower indexes stay valid while deleting. Then the list's current
                         ' contents are re-inserted at its offset.
