@@ -610,7 +610,7 @@ Partial Public Class MainViewModel
             If Not Me.Categories_MainCats_Aktiv.MoveCurrentToNext Then
                 Me.Categories_MainCats_Aktiv.MoveCurrentToPrevious()
             End If
-            If Not Me.Categories_MainCats_Aktiv.IsAddingNew Or Me.Categories_MainCats_Aktiv.IsEditingItem Then
+            If Not (Me.Categories_MainCats_Aktiv.IsAddingNew Or Me.Categories_MainCats_Aktiv.IsEditingItem) Then
                 Me.Categories_MainCats_Aktiv.Filter = AddressOf Filters.MainCatsAktiv
             End If
         End If
@@ -619,11 +619,11 @@ Partial Public Class MainViewModel
             If Not Me.Categories_Aktiv.MoveCurrentToNext Then
                 Me.Categories_Aktiv.MoveCurrentToPrevious()
             End If
-            If Not Me.Categories_Aktiv.IsAddingNew Or Me.Categories_Aktiv.IsEditingItem Then
+            If Not (Me.Categories_Aktiv.IsAddingNew Or Me.Categories_Aktiv.IsEditingItem) Then
                 Me.Categories_Aktiv.Filter = AddressOf Filters.CatsAktiv
+                Me.Categories_Aktiv.SortDescriptions.Clear()
+                Me.Categories_Aktiv.SortDescriptions.Add(New System.ComponentModel.SortDescription("fullname", System.ComponentModel.ListSortDirection.Ascending))
             End If
-            Me.Categories_Aktiv.SortDescriptions.Clear()
-            Me.Categories_Aktiv.SortDescriptions.Add(New System.ComponentModel.SortDescription("fullname", System.ComponentModel.ListSortDirection.Ascending))
         End If
 
     End Sub
