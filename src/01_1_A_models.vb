@@ -931,10 +931,8 @@ Public Class savingtargets_v01
             If v_track_income <> value Then
                 v_track_income = value
                 NotifyPropertyChanged("track_income")
-                ' This only re-notifies target_value; the stored value is not re-signed here.
-                ' A target of 500 still reads 500 after track_income becomes False, until
-                ' target_value is assigned again.
-                NotifyPropertyChanged("target_value")
+                ' Setting target_value again re-signs the stored target by the new rule.
+                target_value = v_target_value
             End If
         End Set
     End Property
