@@ -192,8 +192,9 @@ Public Class person_v01 : Inherits model_base
 
     Public Function totamount_timespan_caluclator(v_begin As DateTime, v_end As DateTime, v_selected_multiplier As Int16) As Decimal
 
-        ' A DateTime equal to Nothing is DateTime.MinValue. These early returns give 0 and leave
-        ' totamount_timespan unchanged.
+        ' A DateTime equal to Nothing is DateTime.MinValue. These early returns give 0 and
+        ' totamount_timespan is reset to 0.
+        v_totamount_timespan = 0
         If v_begin = Nothing Then Return Nothing
         If v_end = Nothing Then Return Nothing
         If nv_person_trans Is Nothing OrElse nv_person_trans.Count = 0 Then Return Nothing
