@@ -615,11 +615,11 @@ Public Class transactions_repeat_v01
     End Property
 
     ''' <summary>
-    ''' This reads transtyp.multiplier directly, so transtyp must be loaded before this property is
-    ''' read.
+    ''' Without a loaded transtyp this gives 0.
     ''' </summary>
     Public ReadOnly Property neutral_state_totamount As Decimal
         Get
+            If transtyp Is Nothing Then Return 0
 
             ' Any multiplier other than 1, 0 or -1 falls out of the Select and the property
             ' returns the Decimal default 0.
