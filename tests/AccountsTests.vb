@@ -1,6 +1,6 @@
 ' Tests of the rules the account, recurring-booking and template jobs rest on: the amount of a booking as seen from
 ' an account (account view, statistics), the extended filter of an account's bookings, and the totals of recurring
-' bookings and templates and of the booking made from a recurring one.
+' bookings and templates and of the booking made from a recurring one, and clearing their receiver, person and state.
 
 Public Class AccountsTests
 
@@ -86,6 +86,27 @@ Public Class AccountsTests
         Assert.Equal(25D, temp.real_totamount)
         temp.nv_transtyp_2_transtemp_back = spending
         Assert.Equal(-25D, temp.real_totamount)
+    End Sub
+
+    <Fact>
+    Public Sub ReceiverPersonAndStateCanBeClearedAgain()
+        Dim booking As New transactions_v01 With {.receiver_id = 2, .person_id = 3, .transstatus_id = 4}
+        booking.receiver_id = Nothing
+        booking.person_id = Nothing
+        booking.transstatus_id = Nothing
+        Assert.Equal({Nothing, Nothing, Nothing}, {booking.receiver_id, booking.person_id, booking.transstatus_id})
+
+        Dim rep As New transactions_repeat_v01 With {.receiver_id = 2, .person_id = 3, .transstatus_id = 4}
+        rep.receiver_id = Nothing
+        rep.person_id = Nothing
+        rep.transstatus_id = Nothing
+        Assert.Equal({Nothing, Nothing, Nothing}, {rep.receiver_id, rep.person_id, rep.transstatus_id})
+
+        Dim temp As New transactions_template_v01 With {.receiver_id = 2, .person_id = 3, .transstatus_id = 4}
+        temp.receiver_id = Nothing
+        temp.person_id = Nothing
+        temp.transstatus_id = Nothing
+        Assert.Equal({Nothing, Nothing, Nothing}, {temp.receiver_id, temp.person_id, temp.transstatus_id})
     End Sub
 
     <Fact>

@@ -15,6 +15,11 @@ Public Class DashboardTests
 
         Dim spending As New savingtargets_v01 With {.track_income = False, .target_value = 400, .current_value = -100}
         Assert.Equal(0.25D, spending.current_value_perc)
+        ' Turning an income target into a spending target re-signs the stored target.
+        Dim switched As New savingtargets_v01 With {.target_value = 400, .current_value = -100}
+        switched.track_income = False
+        Assert.Equal(-400D, switched.target_value)
+        Assert.Equal(0.25D, switched.current_value_perc)
     End Sub
 
     <Fact>

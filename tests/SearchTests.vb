@@ -1,4 +1,4 @@
-' Tests of the rules that the period report and budgets rest on: a category's amount within a timespan, the
+' Tests of the rules that the reports and budgets rest on: a category's and a person's amount within a timespan, the
 ' planned/booked sums of a budget category and the cancel of its editor.
 
 Public Class SearchTests
@@ -23,6 +23,20 @@ Public Class SearchTests
         Assert.Equal(-50D, l_cat.totamount_timespan_caluclator(New Date(2024, 2, 1), New Date(2024, 2, 29)))
         ' An unset bound gives 0.
         Assert.Equal(0D, l_cat.totamount_timespan_caluclator(Nothing, New Date(2024, 2, 29)))
+    End Sub
+
+    <Fact>
+    Public Sub PersonTotalOfATimespanIsResetWhenNoBookingIsLeft()
+        Dim l_person As New person_v01 With {.bezeichnung = "Anna"}
+        l_person.nv_person_trans.Add(New transactions_v01 With {.datum = New Date(2024, 1, 10), .totamount = 100D,
+                                                                .nv_transtyp_trans_back = New trans_typ_v01 With {.multiplier = -1S}})
+        Assert.Equal(-100D, l_person.totamount_timespan_caluclator(New Date(2024, 1, 1), New Date(2024, 1, 31), -1S))
+        Assert.Equal(-100D, l_person.totamount_timespan)
+
+        ' The top-persons report shows the stored total, so it must not keep the sum of deleted bookings.
+        l_person.nv_person_trans.Clear()
+        l_person.totamount_timespan_caluclator(New Date(2024, 1, 1), New Date(2024, 1, 31), -1S)
+        Assert.Equal(0D, l_person.totamount_timespan)
     End Sub
 
     <Fact>
