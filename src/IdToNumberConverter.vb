@@ -76,7 +76,7 @@ Public Class konto_id_converter
         If values.Length <> 2 OrElse values(0).ToString() = "0" OrElse values(0) Is DependencyProperty.UnsetValue OrElse values(0) Is Nothing OrElse values(1) Is Nothing OrElse values(1) Is DependencyProperty.UnsetValue Then Return Nothing
 
         ' Convert.ToInt32 accepts any Integer ID; a non-numeric value throws FormatException.
-        Dim sa As Integer = System.Convert.ToInt32(values(0))
+        Dim v_kto_id As Integer = System.Convert.ToInt32(values(0))
 
         ' Anything other than a ListCollectionView yields Nothing here, and the filter assignment
         ' then throws.
@@ -84,7 +84,7 @@ Public Class konto_id_converter
         ' The filter is set on the view passed in, so every other control bound to that view sees
         ' only this account until the filter is cleared below.
         temp_view_konten.Filter = Function(p)
-                                      Return CType(p, konto_v01).kto_id = sa
+                                      Return CType(p, konto_v01).kto_id = v_kto_id
                                   End Function
         ' Read while the filter is active. The item is used only when exactly one account passed
         ' the filter.
@@ -300,25 +300,25 @@ Public Class multi_converter_amount
 
         ' values(1) must be a transactions_v01 and values(2) a konto_v01. Anything else, such as
         ' DependencyProperty.UnsetValue while a binding is not resolved yet, gives an empty text.
-        Dim v_tag_old As transactions_v01 = TryCast(values(1), transactions_v01)
+        Dim v_trans As transactions_v01 = TryCast(values(1), transactions_v01)
         Dim b_konto As konto_v01 = TryCast(values(2), konto_v01)
-        If v_tag_old Is Nothing OrElse b_konto Is Nothing Then Return String.Empty
+        If v_trans Is Nothing OrElse b_konto Is Nothing Then Return String.Empty
 
         ' Without a transaction type the result is the Integer 0 rather than a formatted string.
-        If v_tag_old.nv_transtyp_trans_back Is Nothing Then Return 0
-        Select Case v_tag_old.nv_transtyp_trans_back.multiplier
+        If v_trans.nv_transtyp_trans_back Is Nothing Then Return 0
+        Select Case v_trans.nv_transtyp_trans_back.multiplier
             Case -1, 1
                 ' {0:C2} formats with the current thread culture, not the culture argument.
                 ' Multipliers -1 and 1 show real_totamount with its own sign.
-                Return String.Format("{0:C2}", v_tag_old.real_totamount)
+                Return String.Format("{0:C2}", v_trans.real_totamount)
             Case Else
                 ' Any other multiplier: the amount is negated on the account the transaction is
                 ' booked on and shown positive on any other account, e.g. totamount 50 shows as
                 ' -50.00 on the booking account.
-                If v_tag_old.konto_id = b_konto.kto_id Then
-                    Return String.Format("{0:C2}", v_tag_old.totamount * -1)
+                If v_trans.konto_id = b_konto.kto_id Then
+                    Return String.Format("{0:C2}", v_trans.totamount * -1)
                 Else
-                    Return String.Format("{0:C2}", v_tag_old.totamount)
+                    Return String.Format("{0:C2}", v_trans.totamount)
                 End If
         End Select
 
@@ -345,22 +345,22 @@ Public Class multi_converter_amount_color
         Dim color_pos_brush As Brush = v_vm.SettingsCurrent.color_pos_value_brush
         Dim color_neg_brush As Brush = v_vm.SettingsCurrent.color_neg_value_brush
 
-        Dim d_tag = TryCast(values(0), transactions_v01)
+        Dim v_trans = TryCast(values(0), transactions_v01)
         Dim b_konto As konto_v01 = TryCast(values(1), konto_v01)
         ' Anything but a booking and an account (e.g. DependencyProperty.UnsetValue while a binding
         ' is not resolved yet) gives no brush.
-        If d_tag Is Nothing OrElse b_konto Is Nothing Then Return Nothing
+        If v_trans Is Nothing OrElse b_konto Is Nothing Then Return Nothing
 
         ' Same sign rule as multi_converter_amount: -1 negative, 1 positive, otherwise negative
         ' only on the booking account. nv_transtyp_trans_back must be set here.
-        Select Case d_tag.nv_transtyp_trans_back.multiplier
+        Select Case v_trans.nv_transtyp_trans_back.multiplier
 
             Case -1
                 Return color_neg_brush
             Case 1
                 Return color_pos_brush
             Case Else
-                If d_tag.konto_id = b_konto.kto_id Then
+                If v_trans.konto_id = b_konto.kto_id Then
                     Return color_neg_brush
                 Else
                     Return color_pos_brush
@@ -384,29 +384,29 @@ Public Class multi_converter_amount_transrep
         If values(1) Is Nothing Then Return String.Empty
         If parameter Is Nothing Then Return String.Empty
 
-        Dim d_tag = TryCast(values(0), transactions_repeat_v01)
+        Dim v_transrep = TryCast(values(0), transactions_repeat_v01)
         Dim b_konto As konto_v01 = TryCast(values(1), konto_v01)
         ' Anything else (e.g. DependencyProperty.UnsetValue while a binding is not resolved yet) gives
         ' empty text.
-        If d_tag Is Nothing OrElse b_konto Is Nothing Then Return String.Empty
+        If v_transrep Is Nothing OrElse b_konto Is Nothing Then Return String.Empty
         ' The parameter picks the column: -1 shows only the negative side, 1 only the positive
         ' side, anything else always gives empty text. It must parse as a 16-bit number.
         Dim i_real_neutral As Integer = System.Convert.ToInt16(parameter.ToString)
 
         ' Example: multiplier -1 with parameter "1" gives empty text, so the amount appears only
         ' in the -1 column.
-        Select Case d_tag.transtyp.multiplier
+        Select Case v_transrep.transtyp.multiplier
 
             Case -1
                 If i_real_neutral = -1 Then
-                    Return String.Format("{0:C2}", d_tag.real_totamount)
+                    Return String.Format("{0:C2}", v_transrep.real_totamount)
                 Else
                     Return String.Empty
                 End If
 
             Case 1
                 If i_real_neutral = 1 Then
-                    Return String.Format("{0:C2}", d_tag.real_totamount)
+                    Return String.Format("{0:C2}", v_transrep.real_totamount)
                 Else
                     Return String.Empty
                 End If
@@ -414,15 +414,15 @@ Public Class multi_converter_amount_transrep
             Case Else
                 ' Other multipliers use neutral_totamount. It is negated in the -1 column on the
                 ' booking account and shown positive in the 1 column on any other account.
-                If d_tag.konto_id = b_konto.kto_id Then
+                If v_transrep.konto_id = b_konto.kto_id Then
                     If i_real_neutral = -1 Then
-                        Return String.Format("{0:C2}", d_tag.neutral_totamount * -1)
+                        Return String.Format("{0:C2}", v_transrep.neutral_totamount * -1)
                     Else
                         Return String.Empty
                     End If
                 Else
                     If i_real_neutral = 1 Then
-                        Return String.Format("{0:C2}", d_tag.neutral_totamount)
+                        Return String.Format("{0:C2}", v_transrep.neutral_totamount)
                     Else
                         Return String.Empty
                     End If

@@ -651,14 +651,14 @@ Public Class transactions_repeat_v01
 
                 ' Only the platform newline sequence is replaced. A lone line feed stays in the
                 ' text.
-                Dim koko As String = comment.Replace(Environment.NewLine, " ")
+                Dim s As String = comment.Replace(Environment.NewLine, " ")
 
                 ' Up to 39 characters are returned unchanged. Longer text is cut to 39 characters
                 ' plus "...", so a 50-character comment becomes 42 characters.
-                If koko.Length < 40 Then
-                    Return koko
+                If s.Length < 40 Then
+                    Return s
                 Else
-                    Return koko.Substring(0, 39) & "..."
+                    Return s.Substring(0, 39) & "..."
                 End If
             End If
 

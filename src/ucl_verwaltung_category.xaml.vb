@@ -14,9 +14,9 @@ Public Class ucl_verwaltung_category
         ' throw.
         Dim listCollectionView = DirectCast(DirectCast(sender, DataGrid).ItemsSource, ListCollectionView)
         If e.EditAction = DataGridEditAction.Commit Then
-            Dim newPerson = TryCast(e.Row.DataContext, category_v01)
+            Dim v_category = TryCast(e.Row.DataContext, category_v01)
             ' The item ends its own edit before the view leaves add or edit mode.
-            newPerson.EndEdit()
+            v_category.EndEdit()
 
             ' A row is either new or existing, so both view states are checked.
             If listCollectionView.IsAddingNew Then

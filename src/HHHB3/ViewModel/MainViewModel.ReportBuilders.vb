@@ -291,12 +291,12 @@ Namespace HHHB3.ViewModel
 
                 For i = 0 To v_rep.count - 1
                     If v_view.IsCurrentBeforeFirst Then Exit For
-                    Dim v_rec = CType(v_view.CurrentItem, person_v01)
+                    Dim v_pers = CType(v_view.CurrentItem, person_v01)
 
                     ' This reads totamount_timespan, the property the view is sorted on, instead
                     ' of calling the calculator again. The pass above computed it with the
                     ' report's sign.
-                    .ResultFolderTrans.Add(New Tuple(Of String, Decimal)(v_rec.bezeichnung, v_rec.totamount_timespan))
+                    .ResultFolderTrans.Add(New Tuple(Of String, Decimal)(v_pers.bezeichnung, v_pers.totamount_timespan))
                     v_view.MoveCurrentToNext()
                     If v_view.IsCurrentAfterLast Then Exit For
                 Next

@@ -92,10 +92,10 @@ Namespace HHHB3.ViewModel
 
                 Dim mySettings = New MetroDialogSettings() With {.AffirmativeButtonText = "Ja", .NegativeButtonText = "Nein"}
 
-                Dim bln_result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, MainWindow), "Löschvorgang bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
+                Dim result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, MainWindow), "Löschvorgang bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
 
 
-                If bln_result = MessageDialogResult.Affirmative _
+                If result = MessageDialogResult.Affirmative _
             Then
 
 
@@ -155,9 +155,9 @@ Namespace HHHB3.ViewModel
 
                 Dim mySettings = New MetroDialogSettings() With {.AffirmativeButtonText = "Ja", .NegativeButtonText = "Nein"}
 
-                Dim bln_result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, MainWindow), "Vervielfältigung bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
+                Dim result = Await DialogManager.ShowMessageAsync(CType(Application.Current.MainWindow, MainWindow), "Vervielfältigung bestätigen", str_message, MessageDialogStyle.AffirmativeAndNegative, mySettings)
 
-                If bln_result = MessageDialogResult.Affirmative Then
+                If result = MessageDialogResult.Affirmative Then
 
                     For Each item In v_searchdefinition.SelectedObject
 

@@ -260,11 +260,11 @@ Namespace HHHB3.ViewModel
 
                     ' dto.nv_trans_transtag, bezeichnung_help, tagid
                     ' damit die trans_tag_v01 beziehungen zu transaction entstehen, werden nicht die navigation properties unverändert zugewiesen, sondern neue
-                    For Each nt2k In trns.nv_trans_transtag
+                    For Each ntag In trns.nv_trans_transtag
 
                         Dim holdtrns_tag As New trans_tag_v01 With {
-                            .bezeichnung_help = nt2k.bezeichnung_help,
-                            .tagid = nt2k.tagid
+                            .bezeichnung_help = ntag.bezeichnung_help,
+                            .tagid = ntag.tagid
                             }
                         newtrns.nv_trans_transtag.Add(holdtrns_tag)
                         holdtrns_tag = Nothing
