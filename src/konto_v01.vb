@@ -470,7 +470,7 @@ Public Class konto_v01
         Using _suspender.Enter
             ' Fills the merged list while the handlers are detached. Otherwise each add would be
             ' mirrored back into the two child lists.
-            MixedChildren.AddRangeAt(DirectCast(nv_kto_2_trans, System.Collections.IEnumerable).Cast(Of Object).Concat(nv_kto_2_trans_transfer), Integer.MaxValue)
+            MixedChildren.AddRangeAt(nv_kto_2_trans.Cast(Of Object).Concat(nv_kto_2_trans_transfer), Integer.MaxValue)
             With cvMixedChildren
                 .MoveCurrentToFirst()
                 ' Live sorting reorders only the view. MixedChildren keeps its block order, and
@@ -550,7 +550,7 @@ Public Class konto_v01
                         For i = _first - 1 To _offset Step -1
                             MixedChildren.RemoveAt(i)
                         Next
-                        MixedChildren.AddRangeAt(DirectCast(DirectCast(sender, IList), System.Collections.IEnumerable).Cast(Of Object), _offset)
+                        MixedChildren.AddRangeAt(DirectCast(sender, IList).Cast(Of Object), _offset)
                     Case NotifyCollectionChangedAction.Replace
                         MixedChildren(e.NewStartingIndex + _offset) = e.NewItems(0)
                 End Select

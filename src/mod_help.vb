@@ -50,7 +50,7 @@ Module mod_help
         If v_res Is Nothing Then
             Return New System.Windows.Media.SolidColorBrush(Media.Colors.Black)
         Else
-            Return CType(v_res, System.Windows.Media.SolidColorBrush)
+            Return v_res
         End If
     End Function
 
@@ -186,11 +186,7 @@ Module mod_help
         If v_key = String.Empty Then Return Nothing
         ' FindResource throws for an unknown key.
         Dim v_res = CType(Application.Current.FindResource(v_key), Imaging.BitmapImage)
-        If v_res Is Nothing OrElse (TypeOf v_res Is Imaging.BitmapImage) = False Then
-            Return Nothing
-        Else
-            Return CType(v_res, Imaging.BitmapImage)
-        End If
+        Return v_res
     End Function
 
     ''' <summary>

@@ -527,7 +527,7 @@ Namespace HHHB3.ViewModel
             ' Needs both the watcher switched on and a path set. A path of only spaces still
             ' passes, because IsNullOrEmpty does not trim. SettingsCurrent itself must not be
             ' Nothing.
-            Return CBool(SettingsCurrent.doc_watcher_use AndAlso Not String.IsNullOrEmpty(SettingsCurrent.doc_watcher_path))
+            Return SettingsCurrent.doc_watcher_use AndAlso Not String.IsNullOrEmpty(SettingsCurrent.doc_watcher_path)
         End Function
 
         Private Sub KontoAddDirectLambda()

@@ -541,7 +541,7 @@ Partial Public Class MainViewModel
             ' ClearAll runs first. The loop then adds every active account without a Contains
             ' check.
             .ClearAll(False, True)
-            For Each k As konto_v01 In CType(Me.Konten_Aktiv, Global.System.Collections.IEnumerable)
+            For Each k As konto_v01 In Me.Konten_Aktiv
                 .Selected_Kontos.AddNewItem(k)
             Next
 
@@ -580,7 +580,7 @@ Partial Public Class MainViewModel
             ' ClearAll runs first. The loop then adds every active person without a Contains
             ' check.
             .ClearAll(True, False)
-            For Each k As person_v01 In CType(Me.Persons_Aktiv, Global.System.Collections.IEnumerable)
+            For Each k As person_v01 In Me.Persons_Aktiv
                 .Selected_Persons.AddNewItem(k)
             Next
 
