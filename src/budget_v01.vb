@@ -229,8 +229,7 @@ Partial Public Class budget_v01
                         Else
                             num_of_years += 1
                         End If
-                        Dim num_of_quarteryears As Long = num_of_years * 4
-                        Return num_of_quarteryears
+                        Return num_of_years * 4
                     Case "halfyear"
                         ' Same calendar-year rule as for quarters, with 2 half-years per year
                         ' touched.
@@ -241,9 +240,7 @@ Partial Public Class budget_v01
                         Else
                             num_of_years += 1
                         End If
-                        Dim num_of_halfyears As Long = num_of_years * 2
-
-                        Return num_of_halfyears
+                        Return num_of_years * 2
                     Case "year"
                         ' Calendar years touched, inclusive. A range spanning two year numbers
                         ' gives 2.
@@ -347,9 +344,7 @@ Partial Public Class budget_v01
                     Dim c As System.Drawing.Color = System.Drawing.ColorTranslator.FromHtml(color)
                     Dim c2 As System.Windows.Media.Color
                     c2 = System.Windows.Media.Color.FromArgb(c.A, c.R, c.G, c.B)
-                    Dim scb As SolidColorBrush
-                    scb = New SolidColorBrush(c2)
-                    Return scb
+                    Return New SolidColorBrush(c2)
                 Catch ex As Exception
                     Return mod_help.ColorBrushFromResources("IdealForegroundColorBrush")
                 End Try

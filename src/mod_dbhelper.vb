@@ -56,9 +56,7 @@ Module mod_dbhelper
         Dim v_current_db As String = mod_help.GetValueFromRegistryKey("db_lastused")
         Dim v_db_vorstring As String = "Data Source="
 
-        Dim connectionString As String = ";" & v_db_vorstring & v_current_db
-
-        Return connectionString
+        Return ";" & v_db_vorstring & v_current_db
 
     End Function
 

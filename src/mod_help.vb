@@ -21,8 +21,7 @@ Module mod_help
         Try
             ' GetValue returns "" when the value is absent. It returns Nothing when the key is
             ' absent, and then ToString throws and the catch returns Nothing.
-            Dim v_out As String = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\CalsaVik\HHHB3", v_key, "").ToString
-            Return v_out
+            Return My.Computer.Registry.GetValue("HKEY_CURRENT_USER\Software\CalsaVik\HHHB3", v_key, "").ToString
         Catch ex As Exception
             cls_logger.v_logger.Error("GetValueFromRegistryKey failed with " & ex.Message)
             Return Nothing

@@ -12,8 +12,7 @@ Public Class person_v01 : Inherits model_base
             ' Raising ValidStatus here makes bindings re-read the overall status each time a
             ' column's error is queried.
             NotifyPropertyChanged("ValidStatus")
-            Dim ValidationErrorString = GetPropertyValidationError(columnName)
-            Return ValidationErrorString
+            Return GetPropertyValidationError(columnName)
         End Get
     End Property
     <Key>

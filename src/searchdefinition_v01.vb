@@ -595,8 +595,7 @@ Public Class searchdefinition_v01
                 ' brush.
                 Dim drawingColor = System.Drawing.ColorTranslator.FromHtml(color)
                 Dim mediaColor = System.Windows.Media.Color.FromArgb(drawingColor.A, drawingColor.R, drawingColor.G, drawingColor.B)
-                Dim brush = New System.Windows.Media.SolidColorBrush(mediaColor)
-                Return brush
+                Return New System.Windows.Media.SolidColorBrush(mediaColor)
             Catch ex As Exception
                 Return mod_help.ColorBrushFromResources("IdealForegroundColorBrush")
 

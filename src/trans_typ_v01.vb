@@ -133,8 +133,7 @@ Public Class trans_typ_v01
                 'SystemColors siehe hier: https://www.codeproject.com/Tips/381273/Find-the-System-Color-from-its-Name
                 Dim oSDrawingcolor = System.Drawing.ColorTranslator.FromHtml(color)
                 Dim oSolidColor = System.Windows.Media.Color.FromArgb(oSDrawingcolor.A, oSDrawingcolor.R, oSDrawingcolor.G, oSDrawingcolor.B)
-                Dim brush = New SolidColorBrush(oSolidColor)
-                Return brush
+                Return New SolidColorBrush(oSolidColor)
             Catch ex As Exception
                 Return ColorBrushFromResources("IdealForegroundColorBrush")
             End Try

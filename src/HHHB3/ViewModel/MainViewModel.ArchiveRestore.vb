@@ -87,8 +87,7 @@ Partial Public Class MainViewModel
                         Case TypeOf (ArchivSelectedItems(i)) Is konto_v01
                             CType(ArchivSelectedItems(i), konto_v01).aktiv = True
                             Dim konto = CType(ArchivSelectedItems(i), konto_v01)
-                            Dim konto_cp = konto
-                            With konto_cp
+                            With konto
                                 .BeginEdit()
                                 .aktiv = New Boolean?(True)
                                 .EndEdit()

@@ -14,8 +14,7 @@ Partial Public Class MainViewModel
 
 #Region "special folders section"
     Private Sub InitSpecialFolders()
-        Dim fol As ObservableCollection(Of cls_specialfolderitem) = Me.__specialfolders
-        With fol
+        With Me.__specialfolders
 
             .Add(New cls_specialfolderitem With {.FolderName = "Desktop", .FolderPath = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), .FolderPicture = mod_help.FindResourceImage("Desktop")})
             .Add(New cls_specialfolderitem With {.FolderName = "Dokumente", .FolderPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal), .FolderPicture = mod_help.FindResourceImage("DocumentFolder")})

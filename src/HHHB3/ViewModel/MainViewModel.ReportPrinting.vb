@@ -215,8 +215,7 @@ Partial Public Class MainViewModel
                 .RowDefinitions.Add(New RowDefinition())
 
                 For Each entry In myColumns
-                    Dim mycobun = .ColumnDefinitions
-                    mycobun.Add(New ColumnDefinition With {
+                    .ColumnDefinitions.Add(New ColumnDefinition With {
                         .Width = New GridLength(entry.Value, GridUnitType.Star)
                         })
 
@@ -264,8 +263,7 @@ Partial Public Class MainViewModel
                     .RowDefinitions.Add(New RowDefinition())
 
                     For Each entry In myColumns
-                        Dim myCollCount = .ColumnDefinitions
-                        myCollCount.Add(New ColumnDefinition With {
+                        .ColumnDefinitions.Add(New ColumnDefinition With {
                                         .Width = New GridLength(entry.Value, GridUnitType.Star)
                                         })
                     Next

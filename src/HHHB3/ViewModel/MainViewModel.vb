@@ -440,10 +440,8 @@ Namespace HHHB3.ViewModel
             Dim xpsdw As XpsDocumentWriter = PrintQueue.CreateXpsDocumentWriter(myPrintableArea)
             ' Keep this before the wrapper below, which is built on this paginator.
             idpSource.DocumentPaginator.ComputePageCount() 'Erforderlich für totalpagecoount
-            Dim dp = idpSource.DocumentPaginator
             'Page Info for individual pagenr printing 1 to X
-            Dim dps As DocumentPaginatorWrapper = New DocumentPaginatorWrapper(idpSource.DocumentPaginator, New System.Windows.Size(1104, 768), New System.Windows.Size(20, 45))
-            dp = dps
+            Dim dp As DocumentPaginator = New DocumentPaginatorWrapper(idpSource.DocumentPaginator, New System.Windows.Size(1104, 768), New System.Windows.Size(20, 45))
 
             ' CreateXpsDocumentWriter with a PrintDocumentImageableArea argument shows the print
             ' dialog and returns Nothing when the user cancels. In that case nothing is written,
