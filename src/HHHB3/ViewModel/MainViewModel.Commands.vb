@@ -221,7 +221,7 @@ Partial Public Class MainViewModel
                 .FileName = v_filename & ".hhdb3"
             End If
 
-            .Filter = "HHHB3 Datenbank (*.hhdb3)|*.hhdb3"
+            .Filter = DbFileFilter
             .Title = "Datenbank erstellen"
         End With
 
