@@ -413,9 +413,8 @@ Public Class transactions_template_v01
 
     Public ReadOnly Property ToolTipRibbon() As String
         Get
-            ' Both the type and the account navigation must be loaded, because Nothing in either
-            ' throws here. A Nothing comment appends nothing.
-            Return "Typ: " + nv_transtyp_2_transtemp_back.bezeichnung + Environment.NewLine + "für Konto: " + nv_kto_2_transtemp_back.bezeichnung + Environment.NewLine + "Betrag: " + String.Format("{0:C}", totamount) + Environment.NewLine + "Bemerkung:" + Environment.NewLine + comment
+            ' A type or account navigation that is not loaded yet, and a Nothing comment, append nothing.
+            Return "Typ: " + nv_transtyp_2_transtemp_back?.bezeichnung + Environment.NewLine + "für Konto: " + nv_kto_2_transtemp_back?.bezeichnung + Environment.NewLine + "Betrag: " + String.Format("{0:C}", totamount) + Environment.NewLine + "Bemerkung:" + Environment.NewLine + comment
         End Get
     End Property
 

@@ -78,6 +78,7 @@ Public Class AccountsTests
     Public Sub TemplateTotalsComeFromItsCategoryLines()
         Dim temp As New transactions_template_v01 With {.bezeichnung = "Einkauf"}
         Assert.Equal(0D, temp.neutral_totamount)
+        Assert.StartsWith("Typ: " & Environment.NewLine & "für Konto: " & Environment.NewLine, temp.ToolTipRibbon)
         temp.nv_transtemp_2_kat.Add(New transtemp_2_kat With {.amount = 20, .category_id = 1})
         temp.nv_transtemp_2_kat.Add(New transtemp_2_kat With {.amount = 5, .category_id = 2})
         Assert.Equal(25D, temp.neutral_totamount)
