@@ -203,11 +203,9 @@ Public Class transactions_template_v01
             Return v_transstatus_id
         End Get
         Set(value As Integer?)
-            ' In VB, comparing with a Nothing operand yields Nothing, which If treats as False.
-            ' Without the Is Nothing test, the first assignment after Nothing would be skipped.
-            ' Assigning Nothing while a value is held also compares as Nothing, so the stored
-            ' value is kept and no notification is raised.
-            If v_transstatus_id <> value OrElse v_transstatus_id Is Nothing Then
+            ' While the stored id is Nothing, every assignment passes this check and raises a
+            ' notification, even when the new value is also Nothing.
+            If Not Nullable.Equals(v_transstatus_id, value) OrElse v_transstatus_id Is Nothing Then
                 ' An incoming 0 is stored as Nothing, so 0 never reaches the nullable foreign key.
                 If value = 0 Then
                     v_transstatus_id = Nothing
@@ -227,7 +225,7 @@ Public Class transactions_template_v01
         End Get
         Set(value As Integer?)
             ' Same Nothing and 0 handling as transstatus_id.
-            If v_receiver_id <> value OrElse v_receiver_id Is Nothing Then
+            If Not Nullable.Equals(v_receiver_id, value) OrElse v_receiver_id Is Nothing Then
                 If value = 0 Then
                     v_receiver_id = Nothing
                 Else
@@ -246,7 +244,7 @@ Public Class transactions_template_v01
         End Get
         Set(value As Integer?)
             ' Same Nothing and 0 handling as transstatus_id.
-            If v_person_id <> value OrElse v_person_id Is Nothing Then
+            If Not Nullable.Equals(v_person_id, value) OrElse v_person_id Is Nothing Then
                 If value = 0 Then
                     v_person_id = Nothing
                 Else
@@ -366,8 +364,8 @@ Public Class transactions_template_v01
         Get
             Dim _tip As String = ""
 
-            _tip = "Typ: " & nv_transtyp_2_transtemp_back.bezeichnung & Environment.NewLine
-            _tip &= "für Konto: " & nv_kto_2_transtemp_back.bezeichnung & Environment.NewLine
+            _tip = "Typ: " & nv_transtyp_2_transtemp_back?.bezeichnung & Environment.NewLine
+            _tip &= "für Konto: " & nv_kto_2_transtemp_back?.bezeichnung & Environment.NewLine
             _tip &= "Betrag: " & String.Format("{0:C}", totamount) & Environment.NewLine
             _tip &= "Bemerkung:" & Environment.NewLine
             _tip &= comment
