@@ -40,8 +40,8 @@ Public Class trans_2_kat
 
             End Select
 
-            ' v_haserrors reflects only the column checked last, since each call overwrites it.
-            If String.IsNullOrEmpty(errortext) Then
+            ' v_haserrors reflects every rule of the split, whichever column was checked.
+            If String.IsNullOrEmpty(errortext) AndAlso Me.transaction_id <> 0 AndAlso Me.amount <> 0 AndAlso Me.category_id <> 0 Then
                 Me.v_haserrors = False
             Else
                 Me.v_haserrors = True

@@ -34,8 +34,7 @@ Public Class transactions_template_v01
 #Region "validation"
     ''' <summary>
     ''' The hasErrors flag is overwritten on every call from the one column checked. It therefore
-    ''' reflects the last column WPF queried, not the whole record. Columns without a rule reset it
-    ''' to False.
+    ''' reflects the last column WPF queried that has a rule; columns without a rule leave it as it was.
     ''' </summary>
     Default Public Overrides ReadOnly Property ErrorItem(ByVal columnName As String) As String
         Get
@@ -65,6 +64,7 @@ Public Class transactions_template_v01
                         result = "Typ darf nicht leer sein"
                     End If
                 Case Else
+                    Return result
 
             End Select
             If String.IsNullOrEmpty(result) Then
